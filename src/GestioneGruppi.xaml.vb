@@ -59,9 +59,12 @@ Partial Public Class GestioneGruppi
         End If
 
         'mostra i contatti nella pagina
-        Dim myElement As FrameworkElement
-        For child As Integer = 0 To VisualTreeHelper.GetChildrenCount(GridDeiGruppi) - 1
-            myElement = VisualTreeHelper.GetChild(GridDeiGruppi, child)
+        Dim Elementi As New List(Of FrameworkElement)
+        For Each myBorder As Border In GridDeiGruppi.Children
+            Elementi.Add(myBorder)
+            Elementi.AddRange(CType(myBorder.Child, Grid).Children.OfType(Of FrameworkElement))
+        Next
+        For Each myElement As FrameworkElement In Elementi
             Dim SottoNome() As String = myElement.Name.Split("_")
             Dim Categoria As String = SottoNome(0)
             Dim nome As Integer = Integer.Parse(SottoNome(1))

@@ -194,8 +194,8 @@ Public Class Registrazione
                         popThumb.ShowDialog()
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
-                        Return
                     End Try
+                    Return
                 End If
 
 

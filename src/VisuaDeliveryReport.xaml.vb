@@ -249,7 +249,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
             GenerateHtmlPage = PHP("http://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
             listaId = ""
             Id = 0
-            Threading.Thread.Sleep(300)
+            System.Threading.Thread.Sleep(300)
             Dim Lista() As String = Split(GenerateHtmlPage, Chr(20))
             If Lista.Length < 2 Then
                e.Result = GenerateHtmlPage
@@ -379,7 +379,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          End Try
          ' carica le info nela collection
          Try
-            If listaDati.Count < 0 Then
+            If listaDati.Count = 0 Then
                Dim mssg As New Msg1opzioni1Riga
                My.Settings.Messaggio1Riga = "No text message to be displayed"
                mssg.ShowDialog()

@@ -85,7 +85,7 @@ Public Class VisuaSmsBloccati
         My.Settings.Messaggio1Riga = "Do you want to reset the retry attempts?"
         messaggio.ShowDialog()
 
-        If (messaggio.DialogResult <> True) Then
+        If (messaggio.DialogResult = True) Then
 
             For h = 0 To ListView1.SelectedItems.Count - 1
 
@@ -130,7 +130,7 @@ Public Class VisuaSmsBloccati
                 ris = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/AzzeraNumTentativi.php", "POST", data)
                 data = ""
                 ContaSms = 0
-                Threading.Thread.Sleep(300)
+                System.Threading.Thread.Sleep(300)
                 Dim Myarr As String()
                 Myarr = Split(ris, Chr(20))
                 If Myarr.Length < 2 Then
@@ -352,7 +352,7 @@ Public Class VisuaSmsBloccati
         My.Settings.Messaggio1Riga = "Do you really want to delete this sms?"
         messaggio.ShowDialog()
 
-        If (messaggio.DialogResult <> True) Then
+        If (messaggio.DialogResult = True) Then
 
             For h = 0 To ListView1.SelectedItems.Count - 1
 
@@ -396,7 +396,7 @@ Public Class VisuaSmsBloccati
                 risu = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/CancellaSmsBlocked.php", "POST", data)
                 data = ""
                 ContaSms = 0
-                Threading.Thread.Sleep(300)
+                System.Threading.Thread.Sleep(300)
                 Dim Myarr As String()
                 Myarr = Split(risu, Chr(20))
                 If Myarr.Length < 2 Then

@@ -576,7 +576,7 @@ Partial Public Class WinVisualizzazioni
             Msg1OpzioneInternet1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim ComboGruppo As New ComboGruppo
+        Dim ComboGruppo As New ScegliGruppoPerIncomingSms
         ComboGruppo.ShowDialog()
         ' DialogResult is a nullable Boolean. Closing the picker without setting it leaves
         ' Nothing, and Nothing And True is Nothing, which If treats as False. A chosen but empty
