@@ -169,6 +169,7 @@ Public Class Login
             MsgBox(ex.Message, MsgBoxStyle.MsgBoxSetForeground + MsgBoxStyle.SystemModal)
         End Try
         If FinestraModificaPassword.DialogResult Then
+            TextBoxPassword.Password = My.Settings.Password
         Else
         End If
     End Sub
@@ -183,7 +184,7 @@ Public Class Login
             Dim newPos As Integer = 0
             For i As Integer = 0 To TextBoxNickName.Text.Length - 1
                 temp = TextBoxNickName.Text.Substring(i, 1)
-                If "ABCDEFGHIJKLMNOPQRSTUVXYZabcdefghijklmnopqrstuvwxyz1234567890-." _
+                If "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-." _
                 .Contains(temp) = False Then
                     'String.Replace returns a *new* string
                     bl = bl.Replace(temp, String.Empty)

@@ -130,7 +130,7 @@ Partial Public Class ModificaContatto
         ' TextChanged again, and that pass finds nothing left to remove.
         For i As Integer = 0 To TextBoxNuovoNominativo.Text.Length - 1
             test = TextBoxNuovoNominativo.Text.Substring(i, 1)
-            If "ABCDEFGHIJKLMNOPQRSTUVXYZ abcdefghijklmnopqrstuvwxyzòàùèìé1234567890-." _
+            If "ABCDEFGHIJKLMNOPQRSTUVWXYZ abcdefghijklmnopqrstuvwxyzòàùèìé1234567890-." _
             .Contains(test) = False Then
                 temp = temp.Replace(test, String.Empty)
                 numberRemoved += 1

@@ -17,7 +17,7 @@ Public Class Registrazione
 
         For counter As Integer = 0 To TextBoxUserName.Text.Length - 1
             progressiveNumber = TextBoxUserName.Text.Substring(counter, 1)
-            If Not "ABCDEFGHIJKLMNOPQRSTUVXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(progressiveNumber) Then
+            If Not "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(progressiveNumber) Then
                 textHolder = textHolder.Replace(progressiveNumber, String.Empty)
                 removalCount += 1
             End If
@@ -43,7 +43,7 @@ Public Class Registrazione
 
         For counter As Integer = 0 To TextBoxPassword.Text.Length - 1
             progressiveNumber = TextBoxPassword.Text.Substring(counter, 1)
-            If Not "ABCDEFGHIJKLMNOPQRSTUVXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(progressiveNumber) Then
+            If Not "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(progressiveNumber) Then
                 textHolder = textHolder.Replace(progressiveNumber, String.Empty)
                 removalCount += 1
             End If
@@ -301,7 +301,7 @@ Public Class Registrazione
     Private Sub email_Copy_TextChanged(sender As Object, e As TextChangedEventArgs) Handles email_Copy.TextChanged
 
         Dim validCharacter As String
-        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVXYZabcdefghijklmnopqrstuvwxyz1234567890@."
+        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890@."
 
         Dim textHolder As String
         textHolder = Me.email_Copy.Text
@@ -328,7 +328,7 @@ Public Class Registrazione
     Private Sub TextBoxEmail_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxEmail.TextChanged
 
         Dim validCharacter As String
-        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVXYZabcdefghijklmnopqrstuvwxyz1234567890@."
+        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890@."
 
         Dim textHolder As String
         textHolder = Me.TextBoxEmail.Text

@@ -32,22 +32,6 @@ Partial Public Class VisuaDelayedSms
         For i As Integer = 0 To arrSmsInviatiDaTutti.Count - 1
             Dim myDatiPresiDallArr As New DatiSms
             myDatiPresiDallArr = arrSmsInviatiDaTutti.ElementAt(i)
-            Dim partiSms() As String
-            partiSms = Split(myDatiPresiDallArr.SmsText, ",")
-
-            Dim myBytes() As Byte = Nothing
-            ReDim myBytes(partiSms.Length - 2)
-            Dim myByte As Byte
-            Dim mySms As String
-
-
-            For j As Integer = 0 To partiSms.Length - 2
-                myByte = Convert.ToInt32(partiSms(j))
-                myBytes(j) = myByte
-            Next
-
-
-            mySms = System.Text.Encoding.UTF8.GetString(myBytes)
 
             Dim aString() As Byte = Nothing
             Dim aByte As Byte

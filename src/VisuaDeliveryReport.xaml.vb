@@ -379,12 +379,12 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          End Try
          ' carica le info nela collection
          Try
+            myVisuaDati.Clear()
             If listaDati.Count = 0 Then
                Dim mssg As New Msg1opzioni1Riga
                My.Settings.Messaggio1Riga = "No text message to be displayed"
                mssg.ShowDialog()
             Else
-               myVisuaDati.Clear()
                For Ciclo As Integer = 0 To listaDati.Count - 1
                   Dim unElem As New DatiDeliveryReport
                   unElem = listaDati.ElementAt(Ciclo)
