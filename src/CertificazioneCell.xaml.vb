@@ -21,7 +21,7 @@ Public Class CertificazioneCell
         If mypin.Length <> 5 Then
             tuttoOk = False
         Else
-            Dim strarray As String = CallToPhp("http://sms-gateway.example/ControlPanelConBorsellino/CtrPanelCertificazionePin.php", "POST", "UserName=" & UserName & "&NumeroCellulare=" & NumeroCellulare & "&myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
+            Dim strarray As String = CallToPhp("https://sms-gateway.example/ControlPanelConBorsellino/CtrPanelCertificazionePin.php", "POST", "UserName=" & UserName & "&NumeroCellulare=" & NumeroCellulare & "&myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
 
             myArray = Split(strarray, Chr(20))
 

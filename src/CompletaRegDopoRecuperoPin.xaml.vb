@@ -18,7 +18,7 @@ Public Class CompletaRegDopoRecuperoPin
         If mypin.Length <> 5 Then
             tuttoOk = False
         Else
-            Dim strarray As String = CallToPhp("http://sms-gateway.example/ControlPanelConBorsellino/CompletaRegDopoRecuperoPin.php", "POST", "myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
+            Dim strarray As String = CallToPhp("https://sms-gateway.example/ControlPanelConBorsellino/CompletaRegDopoRecuperoPin.php", "POST", "myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
 
             myArray = Split(strarray, Chr(20))
 

@@ -71,6 +71,6 @@ Public Class Costanti
     Public Shared LunghezzaTesto As Integer = 1
     Public Shared listContattiCancellati As List(Of String)
 
-    Public Const MyServer As String = "http://server.example/TuaSimIta/ControlPanelConBorsellino/"
+    Public Const MyServer As String = "https://server.example/TuaSimIta/ControlPanelConBorsellino/"
     Public Const NumSmsPacchettoPOST As Integer = 300
 End Class

@@ -196,7 +196,7 @@ Public Class GestioneContattiImportati
             'chiamo AggiungiContattiAGruppo.php sul server passando il nome del gruppo e l'elenco dei contatti
 
             Dim StrPostData As String = "&UserName_DorveNix=" & CodificaCampo(My.Settings.NickName) & "&Password_DorveNix=" & CodificaCampo(My.Settings.Password) & "&NomeGruppo=" & CodificaCampo(Me.NomeGruppoDiLavoro) & "&ElencoContattiDaAggiungere=" & CodificaCampo(strElencoContattiGruppo)
-            Dim stringa() As String = Split(PHP("http://sms-service.example/TuaSimIta/ControlPanelConBorsellino/AggiungiContattiAGruppo.php", "POST", StrPostData), Chr(20))
+            Dim stringa() As String = Split(PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/AggiungiContattiAGruppo.php", "POST", StrPostData), Chr(20))
             If stringa.Length < 2 Then
                 MyMsMsg1opzioni1Riga("Errore di connessione al server")
                 Me.DialogResult = True

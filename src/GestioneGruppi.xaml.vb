@@ -235,7 +235,7 @@ Partial Public Class GestioneGruppi
                     "&NuovoNomeGruppo=" + NuovoNomeGruppo + _
                      "&VecchioNomeGruppo=" + VecchioNomeGruppo
             ''envio dei dati al server
-            Dim risultato() As String = Split(PHP("http://pannello.example/TuaSimIta/ControlPanelConBorsellino/CambiaNomeGruppo.php", "POST", parameters), Chr(20))
+            Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CambiaNomeGruppo.php", "POST", parameters), Chr(20))
             If risultato.Length < 2 Then
                 MyMsMsg1opzioni1Riga("Errore di connessione al server")
                 Exit Sub
@@ -306,7 +306,7 @@ Partial Public Class GestioneGruppi
             "&Password_DorveNix=" + My.Settings.Password + _
              "&GruppoDaCancellare=" + NomeGruppoCancellato
         ''envio dei dati al server
-        Dim risultato() As String = Split(PHP("http://pannello.example/TuaSimIta/ControlPanelConBorsellino/CancellaGruppo.php", "POST", parameters), Chr(20))
+        Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CancellaGruppo.php", "POST", parameters), Chr(20))
         If risultato.Length < 2 Then
             MyMsMsg1opzioni1Riga("Errore di connessione al server")
             Exit Sub
@@ -626,7 +626,7 @@ Partial Public Class GestioneGruppi
            "&Password_DorveNix=" + My.Settings.Password + _
            "&NomeGruppo=" + NuovoNome
         ''envio dei dati al server
-        Dim risultato() As String = Split(PHP("http://pannello.example/TuaSimIta/ControlPanelConBorsellino/AggiungiGruppoContatti.php", "POST", parameters), Chr(20))
+        Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/AggiungiGruppoContatti.php", "POST", parameters), Chr(20))
         If risultato.Length < 2 Then
             MyMsMsg1opzioni1Riga("Errore di connessione al server")
             Exit Sub

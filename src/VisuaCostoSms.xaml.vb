@@ -50,7 +50,7 @@ Public Class VisuaCostoSms
         Dim prezzo As String = ""
         Dim soglia As String = ""
 
-        data = CStr(PHP("http://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & My.Settings.NickName _
+        data = CStr(PHP("https://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & My.Settings.NickName _
                        & "&Password_DorveNix=" & My.Settings.Password))
         listino = Split(data, Chr(20))
         If listino.Length < 2 Then

@@ -167,7 +167,7 @@ Partial Public Class VisuaDelayedSms
             If num >= 300 Then
                 myStrInvio = "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
 
-                rispostaServer = PHP("http://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)
+                rispostaServer = PHP("https://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)
 
                 myStrInvio = ""
 
@@ -197,7 +197,7 @@ Partial Public Class VisuaDelayedSms
         If num > 0 Then
             myStrInvio = "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
 
-            rispostaServer = PHP("http://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)
+            rispostaServer = PHP("https://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)
         End If
 
 
@@ -287,7 +287,7 @@ Partial Public Class VisuaDelayedSms
 
 
     Sub CaricaSmsDelayed()
-        Dim risultato As String = PHP("http://smsgateway.example/panel/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password)
+        Dim risultato As String = PHP("https://smsgateway.example/panel/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password)
         arrSmsInviatiDaTutti.Clear()
         Dim partiRisultato() As String = Split(risultato, Chr(20))
 

@@ -246,7 +246,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          If Id >= 300 Then
             ' legge dalla pagina Php le info
             listaId = "UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & Id.ToString & listaId
-            GenerateHtmlPage = PHP("http://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
+            GenerateHtmlPage = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
             listaId = ""
             Id = 0
             System.Threading.Thread.Sleep(300)
@@ -263,7 +263,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
       If Id > 0 Then
          ' legge dalla pagina Php le info
          listaId = "UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & Id.ToString & listaId
-         GenerateHtmlPage = PHP("http://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
+         GenerateHtmlPage = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
       End If
       e.Result = GenerateHtmlPage
    End Sub
@@ -341,7 +341,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
 
 #Region "CARICA DELIVERY REPORT"
    Sub CaricaDeliveryReport()
-      Dim GenerateHtmlPage As String = PHP("http://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password))
+      Dim GenerateHtmlPage As String = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password))
       ' carica la collection con tutti i dati
       Dim listaDati As New List(Of DatiDeliveryReport)
       Dim lista() As String = Split(GenerateHtmlPage, Chr(20))

@@ -48,7 +48,7 @@ Public Class VisuaIncomingSms
 
     Private Sub CaricaIncomingSms()
         Dim risposta As String
-        risposta = PHP("http://sms-panel.example/api/VisuaSmsRicevuti.php", _
+        risposta = PHP("https://sms-panel.example/api/VisuaSmsRicevuti.php", _
                "POST", _
                "&UserName_DorveNix=" + My.Settings.NickName + "&Password_DorveNix=" + My.Settings.Password)
 
@@ -221,7 +221,7 @@ Public Class VisuaIncomingSms
                 Messaggio = "UserName_DorveNix=" + My.Settings.NickName + _
                              "&Password_DorveNix=" + My.Settings.Password + _
                              "&NumIdSmsInviati_DorveNix=" + myIndex.ToString + Messaggio
-                rispostaString = PHP("http://sms-panel.example/api/CancellaIncomingSms.php", "POST", Messaggio)
+                rispostaString = PHP("https://sms-panel.example/api/CancellaIncomingSms.php", "POST", Messaggio)
                 Messaggio = ""
                 myIndex = 0
                 Threading.Thread.Sleep(300)
@@ -243,7 +243,7 @@ Public Class VisuaIncomingSms
             Messaggio = "UserName_DorveNix=" + My.Settings.NickName + _
                               "&Password_DorveNix=" + My.Settings.Password + _
                               "&NumIdSmsInviati_DorveNix=" + myIndex.ToString + Messaggio
-            rispostaString = PHP("http://sms-panel.example/api/CancellaIncomingSms.php", "POST", Messaggio)
+            rispostaString = PHP("https://sms-panel.example/api/CancellaIncomingSms.php", "POST", Messaggio)
         End If
         e.Result = rispostaString
     End Sub

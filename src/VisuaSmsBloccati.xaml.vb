@@ -127,7 +127,7 @@ Public Class VisuaSmsBloccati
             If (ContaSms >= 300) Then
 
                 data = "UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")) & "&" & "NumIdSmsInviati_DorveNix=" & ContaSms.ToString & data
-                ris = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/AzzeraNumTentativi.php", "POST", data)
+                ris = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/AzzeraNumTentativi.php", "POST", data)
                 data = ""
                 ContaSms = 0
                 System.Threading.Thread.Sleep(300)
@@ -149,7 +149,7 @@ Public Class VisuaSmsBloccati
         If ContaSms > 0 Then
 
             data = "UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")) & "&" & "NumIdSmsInviati_DorveNix=" & ContaSms.ToString & data
-            ris = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/AzzeraNumTentativi.php", "POST", data)
+            ris = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/AzzeraNumTentativi.php", "POST", data)
 
         End If
 
@@ -240,7 +240,7 @@ Public Class VisuaSmsBloccati
 
     Sub CaricaSmsBloccati()
 
-        Dim risu As String = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaSmsBloccati.php", "POST", "&UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")))
+        Dim risu As String = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaSmsBloccati.php", "POST", "&UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")))
 
         Costanti.arrDatiSmsBlocked.Clear()
 
@@ -393,7 +393,7 @@ Public Class VisuaSmsBloccati
             If (ContaSms >= 300) Then
 
                 data = "UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")) & "&" & "NumIdSmsInviati_DorveNix=" & ContaSms.ToString & data
-                risu = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/CancellaSmsBlocked.php", "POST", data)
+                risu = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/CancellaSmsBlocked.php", "POST", data)
                 data = ""
                 ContaSms = 0
                 System.Threading.Thread.Sleep(300)
@@ -415,7 +415,7 @@ Public Class VisuaSmsBloccati
         If ContaSms > 0 Then
 
             data = "UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")) & "&" & "NumIdSmsInviati_DorveNix=" & ContaSms.ToString & data
-            risu = PHP("http://service-host.example/TuaSimIta/ControlPanelConBorsellino/CancellaSmsBlocked.php", "POST", data)
+            risu = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/CancellaSmsBlocked.php", "POST", data)
 
         End If
 

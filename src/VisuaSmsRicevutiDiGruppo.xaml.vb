@@ -131,7 +131,7 @@ Public Class VisuaSmsRicevutiDiGruppo
 
     Private Sub CaricaIncomingSms()
         Dim result As String
-        result = PHP("http://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/VisuaSmsRicevuti.php", "POST", "&UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password)
+        result = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/VisuaSmsRicevuti.php", "POST", "&UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password)
 
         arrDatiIncomingSms.Clear()
         Dim arrDati() As String = Split(result, Chr(20))
@@ -277,7 +277,7 @@ Public Class VisuaSmsRicevutiDiGruppo
             contatore += 1
             If (contatore >= 300) Then
                 datiDaInviareASpeed = ("UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
-                retString = PHP("http://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
+                retString = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
                 datiDaInviareASpeed = ""
                 contatore = 0
                 Thread.Sleep(300)
@@ -296,7 +296,7 @@ Public Class VisuaSmsRicevutiDiGruppo
 
         If contatore > 0 Then
             datiDaInviareASpeed = ("UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
-            retString = PHP("http://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
+            retString = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
         End If
         e.Result = retString
     End Sub

@@ -47,7 +47,7 @@ Partial Public Class modificaContatti
         Dim CellulareDaCancellare2 As String = Replace(CellulareDaCancellare, "+", "00")
 
         Dim PostDataString As String = "&UserName_DorveNix=" + CodificaCampo(My.Settings.NickName) + "&Password_DorveNix=" + CodificaCampo(My.Settings.Password) + "&NomeGruppo=" + CodificaCampo(NomeGruppoDiLavoro) + "&PhoneNumberDaCancellare=" + CodificaCampo(CellulareDaCancellare2)
-        Dim MyPhpAnswerString As String = PHP("http://sms-service.example/TuaSimIta/ControlPanelConBorsellino/CancellaContattoDaGruppo.php", "POST", PostDataString)
+        Dim MyPhpAnswerString As String = PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/CancellaContattoDaGruppo.php", "POST", PostDataString)
 
         Dim s As String() = Split(MyPhpAnswerString, Chr(20))
         If s.Length < 2 Then
@@ -119,7 +119,7 @@ Partial Public Class modificaContatti
         Dim CellulareNuovo2 As String = Replace(PhoneNumber_Nuovo, "+", "00")
 
         Dim PostDataString As String = "&UserName_DorveNix=" + CodificaCampo(My.Settings.NickName) + "&Password_DorveNix=" + CodificaCampo(My.Settings.Password) + "&NomeGruppo=" + CodificaCampo(NomeGruppoDiLavoro) + "&PhoneVecchio=" + CodificaCampo(CellulareVecchio2) + "&PhoneNuovo=" + CodificaCampo(CellulareNuovo2) + "&NominativoNuovo=" + CodificaCampo(Nominativo_Nuovo)
-        Dim MyPhpAnswerString As String = PHP("http://sms-service.example/TuaSimIta/ControlPanelConBorsellino/ModificaContatto.php", "POST", PostDataString)
+        Dim MyPhpAnswerString As String = PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/ModificaContatto.php", "POST", PostDataString)
 
 
         Dim s As String() = Split(MyPhpAnswerString, Chr(20))
