@@ -230,10 +230,10 @@ Partial Public Class GestioneGruppi
         Dim NuovoNomeGruppo As String = ""
         If frm.DialogResult = True Then
             NuovoNomeGruppo = frm.NuovoNomeGruppo
-            Dim parameters As String = "UserName_DorveNix=" & My.Settings.NickName & _
-                    "&Password_DorveNix=" + My.Settings.Password + _
-                    "&NuovoNomeGruppo=" + NuovoNomeGruppo + _
-                     "&VecchioNomeGruppo=" + VecchioNomeGruppo
+            Dim parameters As String = "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & _
+                    "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
+                    "&NuovoNomeGruppo=" + CodificaParametro(NuovoNomeGruppo) + _
+                     "&VecchioNomeGruppo=" + CodificaParametro(VecchioNomeGruppo)
             ''envio dei dati al server
             Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CambiaNomeGruppo.php", "POST", parameters), Chr(20))
             If risultato.Length < 2 Then
@@ -302,9 +302,9 @@ Partial Public Class GestioneGruppi
             Exit Sub
         End If
 
-        Dim parameters As String = "UserName_DorveNix=" & My.Settings.NickName & _
-            "&Password_DorveNix=" + My.Settings.Password + _
-             "&GruppoDaCancellare=" + NomeGruppoCancellato
+        Dim parameters As String = "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & _
+            "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
+             "&GruppoDaCancellare=" + CodificaParametro(NomeGruppoCancellato)
         ''envio dei dati al server
         Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CancellaGruppo.php", "POST", parameters), Chr(20))
         If risultato.Length < 2 Then
@@ -622,9 +622,9 @@ Partial Public Class GestioneGruppi
             Exit Sub
         End If
 
-        Dim parameters As String = "UserName_DorveNix=" & My.Settings.NickName & _
-           "&Password_DorveNix=" + My.Settings.Password + _
-           "&NomeGruppo=" + NuovoNome
+        Dim parameters As String = "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & _
+           "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
+           "&NomeGruppo=" + CodificaParametro(NuovoNome)
         ''envio dei dati al server
         Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/AggiungiGruppoContatti.php", "POST", parameters), Chr(20))
         If risultato.Length < 2 Then

@@ -369,7 +369,7 @@ Public Class SelezionaAlias
                 End Try
 
                 Dim str() As String
-                str = Split(PHP("https://sms-gateway.example/TuaSimIta/ControlPanelConBorsellino/SetNuovoAlias.php", "POST", "UserName=" + WebUtility.UrlEncode(My.Settings.NickName) + "&NuovoAlias=" + WebUtility.UrlEncode(scelta)), Chr(20))
+                str = Split(PHP("https://sms-gateway.example/TuaSimIta/ControlPanelConBorsellino/SetNuovoAlias.php", "POST", "UserName=" + WebUtility.UrlEncode(My.Settings.NickName) + "&Password=" + WebUtility.UrlEncode(My.Settings.Password) + "&NuovoAlias=" + WebUtility.UrlEncode(scelta)), Chr(20))
                 If str.Length < 2 Then
                     Try
                         Dim Messaggio1Riga As New Msg1opzioni1Riga

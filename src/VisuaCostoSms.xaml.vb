@@ -50,8 +50,8 @@ Public Class VisuaCostoSms
         Dim prezzo As String = ""
         Dim soglia As String = ""
 
-        data = CStr(PHP("https://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & My.Settings.NickName _
-                       & "&Password_DorveNix=" & My.Settings.Password))
+        data = CStr(PHP("https://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) _
+                       & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password)))
         listino = Split(data, Chr(20))
         If listino.Length < 2 Then
             Try

@@ -165,7 +165,7 @@ Partial Public Class VisuaDelayedSms
             myStrInvio = myStrInvio & "&IdSmsKey_" & num.ToString & "=" & S
             num += 1
             If num >= 300 Then
-                myStrInvio = "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
+                myStrInvio = "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
 
                 rispostaServer = PHP("https://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)
 
@@ -195,7 +195,7 @@ Partial Public Class VisuaDelayedSms
         Next
 
         If num > 0 Then
-            myStrInvio = "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
+            myStrInvio = "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
 
             rispostaServer = PHP("https://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)
         End If
@@ -287,7 +287,7 @@ Partial Public Class VisuaDelayedSms
 
 
     Sub CaricaSmsDelayed()
-        Dim risultato As String = PHP("https://smsgateway.example/panel/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password)
+        Dim risultato As String = PHP("https://smsgateway.example/panel/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         arrSmsInviatiDaTutti.Clear()
         Dim partiRisultato() As String = Split(risultato, Chr(20))
 

@@ -50,7 +50,7 @@ Public Class VisuaIncomingSms
         Dim risposta As String
         risposta = PHP("https://sms-panel.example/api/VisuaSmsRicevuti.php", _
                "POST", _
-               "&UserName_DorveNix=" + My.Settings.NickName + "&Password_DorveNix=" + My.Settings.Password)
+               "&UserName_DorveNix=" + CodificaParametro(My.Settings.NickName) + "&Password_DorveNix=" + CodificaParametro(My.Settings.Password))
 
         arrDatiIncomingSms.Clear()
         Dim arrRisp() As String = Split(risposta, Chr(20))
@@ -218,8 +218,8 @@ Public Class VisuaIncomingSms
             myIndex = myIndex + 1
 
             If myIndex >= 300 Then
-                Messaggio = "UserName_DorveNix=" + My.Settings.NickName + _
-                             "&Password_DorveNix=" + My.Settings.Password + _
+                Messaggio = "UserName_DorveNix=" + CodificaParametro(My.Settings.NickName) + _
+                             "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
                              "&NumIdSmsInviati_DorveNix=" + myIndex.ToString + Messaggio
                 rispostaString = PHP("https://sms-panel.example/api/CancellaIncomingSms.php", "POST", Messaggio)
                 Messaggio = ""
@@ -240,8 +240,8 @@ Public Class VisuaIncomingSms
             End If
         Next
         If myIndex > 0 Then
-            Messaggio = "UserName_DorveNix=" + My.Settings.NickName + _
-                              "&Password_DorveNix=" + My.Settings.Password + _
+            Messaggio = "UserName_DorveNix=" + CodificaParametro(My.Settings.NickName) + _
+                              "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
                               "&NumIdSmsInviati_DorveNix=" + myIndex.ToString + Messaggio
             rispostaString = PHP("https://sms-panel.example/api/CancellaIncomingSms.php", "POST", Messaggio)
         End If

@@ -131,7 +131,7 @@ Public Class VisuaSmsRicevutiDiGruppo
 
     Private Sub CaricaIncomingSms()
         Dim result As String
-        result = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/VisuaSmsRicevuti.php", "POST", "&UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password)
+        result = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/VisuaSmsRicevuti.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
 
         arrDatiIncomingSms.Clear()
         Dim arrDati() As String = Split(result, Chr(20))
@@ -276,7 +276,7 @@ Public Class VisuaSmsRicevutiDiGruppo
             datiDaInviareASpeed = datiDaInviareASpeed & "&IdSmsKey_" & contatore.ToString() & "=" & value
             contatore += 1
             If (contatore >= 300) Then
-                datiDaInviareASpeed = ("UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
+                datiDaInviareASpeed = ("UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
                 retString = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
                 datiDaInviareASpeed = ""
                 contatore = 0
@@ -295,7 +295,7 @@ Public Class VisuaSmsRicevutiDiGruppo
         Next
 
         If contatore > 0 Then
-            datiDaInviareASpeed = ("UserName_DorveNix=" & My.Settings.NickName & "&Password_DorveNix=" & My.Settings.Password & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
+            datiDaInviareASpeed = ("UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
             retString = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
         End If
         e.Result = retString
