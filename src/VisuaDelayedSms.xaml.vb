@@ -36,8 +36,10 @@ Partial Public Class VisuaDelayedSms
             Dim aString() As Byte = Nothing
             Dim aByte As Byte
 
-            ReDim aString(myDatiPresiDallArr.SmsText.Length)
+            ReDim aString(myDatiPresiDallArr.SmsText.Length - 1)
             For j As Integer = 0 To myDatiPresiDallArr.SmsText.Length - 1
+                ' A character above 255 means the text is already decoded: it is shown as it is.
+                If AscW(myDatiPresiDallArr.SmsText(j)) > 255 Then aString = System.Text.Encoding.UTF8.GetBytes(myDatiPresiDallArr.SmsText) : Exit For
                 aByte = Convert.ToInt32(myDatiPresiDallArr.SmsText(j))
 
                 aString(j) = aByte
@@ -242,8 +244,10 @@ Partial Public Class VisuaDelayedSms
                             Dim aString() As Byte = Nothing
                             Dim aByte As Byte
 
-                            ReDim aString(myDatiPresiDallArr.SmsText.Length)
+                            ReDim aString(myDatiPresiDallArr.SmsText.Length - 1)
                             For j As Integer = 0 To myDatiPresiDallArr.SmsText.Length - 1
+                                ' A character above 255 means the text is already decoded: it is shown as it is.
+                                If AscW(myDatiPresiDallArr.SmsText(j)) > 255 Then aString = System.Text.Encoding.UTF8.GetBytes(myDatiPresiDallArr.SmsText) : Exit For
                                 aByte = Convert.ToInt32(myDatiPresiDallArr.SmsText(j))
 
                                 aString(j) = aByte

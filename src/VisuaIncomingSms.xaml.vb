@@ -31,6 +31,8 @@ Public Class VisuaIncomingSms
             Dim myByteStr() As Byte = Nothing
             ReDim myByteStr(myDatiDaAggiungere.TextSms.Length - 1)
             For k As Integer = 0 To myDatiDaAggiungere.TextSms.Length - 1
+                ' A character above 255 means the text is already decoded: it is shown as it is.
+                If AscW(myDatiDaAggiungere.TextSms.Chars(k)) > 255 Then myByteStr = System.Text.Encoding.UTF8.GetBytes(myDatiDaAggiungere.TextSms) : Exit For
                 asciiCode = Convert.ToInt32(myDatiDaAggiungere.TextSms.Chars(k))
                 myByteStr(k) = asciiCode
             Next
@@ -283,6 +285,8 @@ Public Class VisuaIncomingSms
                         Dim myByteStr() As Byte = Nothing
                         ReDim myByteStr(myDatiDaAggiungere.TextSms.Length - 1)
                         For k As Integer = 0 To myDatiDaAggiungere.TextSms.Length - 1
+                            ' A character above 255 means the text is already decoded: it is shown as it is.
+                            If AscW(myDatiDaAggiungere.TextSms.Chars(k)) > 255 Then myByteStr = System.Text.Encoding.UTF8.GetBytes(myDatiDaAggiungere.TextSms) : Exit For
                             asciiCode = Convert.ToInt32(myDatiDaAggiungere.TextSms.Chars(k))
                             myByteStr(k) = asciiCode
                         Next

@@ -35,8 +35,10 @@ Public Class VisuaSmsBloccati
             End If
             Dim c As Byte
             Dim capo() As Byte = Nothing
-            ReDim capo(DatiSmsBlockedTemp.TextSms.Length)
+            ReDim capo(DatiSmsBlockedTemp.TextSms.Length - 1)
             For i As Integer = 0 To (DatiSmsBlockedTemp.TextSms.Length - 1)
+                ' A character above 255 means the text is already decoded: it is shown as it is.
+                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then capo = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
                 c = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
                 capo(i) = c
             Next
@@ -193,8 +195,10 @@ Public Class VisuaSmsBloccati
                             End If
                             Dim c As Byte
                             Dim capo() As Byte = Nothing
-                            ReDim capo(DatiSmsBlockedTemp.TextSms.Length)
+                            ReDim capo(DatiSmsBlockedTemp.TextSms.Length - 1)
                             For i As Integer = 0 To (DatiSmsBlockedTemp.TextSms.Length - 1)
+                                ' A character above 255 means the text is already decoded: it is shown as it is.
+                                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then capo = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
                                 c = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
                                 capo(i) = c
                             Next
@@ -457,8 +461,10 @@ Public Class VisuaSmsBloccati
                             End If
                             Dim c As Byte
                             Dim capo() As Byte = Nothing
-                            ReDim capo(DatiSmsBlockedTemp.TextSms.Length)
+                            ReDim capo(DatiSmsBlockedTemp.TextSms.Length - 1)
                             For i As Integer = 0 To (DatiSmsBlockedTemp.TextSms.Length - 1)
+                                ' A character above 255 means the text is already decoded: it is shown as it is.
+                                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then capo = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
                                 c = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
                                 capo(i) = c
                             Next

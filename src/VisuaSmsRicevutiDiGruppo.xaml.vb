@@ -104,8 +104,10 @@ Public Class VisuaSmsRicevutiDiGruppo
                 rowDatiIncomingSms.TextSms = rowDatiIncomingSms.TextSms.Replace(vbLf, " ")
 
                 Dim utf8_byte() As Byte = Nothing
-                ReDim utf8_byte(rowDatiIncomingSms.TextSms.Length)
+                ReDim utf8_byte(rowDatiIncomingSms.TextSms.Length - 1)
                 For j As Integer = 0 To rowDatiIncomingSms.TextSms.Length - 1
+                    ' A character above 255 means the text is already decoded: it is shown as it is.
+                    If AscW(rowDatiIncomingSms.TextSms(j)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(rowDatiIncomingSms.TextSms) : Exit For
                     abyte = CType(Convert.ToInt32(rowDatiIncomingSms.TextSms(j)), Byte)
                     utf8_byte(j) = abyte
                 Next
@@ -352,8 +354,10 @@ Public Class VisuaSmsRicevutiDiGruppo
                             rowDatiIncomingSms.TextSms = rowDatiIncomingSms.TextSms.Replace(vbLf, " ")
                             Dim abyte As Byte
                             Dim utf8_byte() As Byte = Nothing
-                            ReDim utf8_byte(rowDatiIncomingSms.TextSms.Length)
+                            ReDim utf8_byte(rowDatiIncomingSms.TextSms.Length - 1)
                             For j As Integer = 0 To rowDatiIncomingSms.TextSms.Length - 1
+                                ' A character above 255 means the text is already decoded: it is shown as it is.
+                                If AscW(rowDatiIncomingSms.TextSms(j)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(rowDatiIncomingSms.TextSms) : Exit For
                                 abyte = CType(Convert.ToInt32(rowDatiIncomingSms.TextSms(j)), Byte)
                                 utf8_byte(j) = abyte
                             Next
