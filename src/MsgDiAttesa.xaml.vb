@@ -31,4 +31,8 @@ Partial Public Class MsgDiAttesa
         AddHandler EventClass.ChiudiWinDiAttesaUpLoad, AddressOf GestioneChiudiWinDiAttesa
         Label1.Content = myMessage
     End Sub
+
+    Private Sub Window_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Closed
+        RemoveHandler EventClass.ChiudiWinDiAttesaUpLoad, AddressOf GestioneChiudiWinDiAttesa
+    End Sub
 End Class

@@ -272,6 +272,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
       ' verifica se c'è stata qualche eccezione non gestita nel BW
       If Not (e.Error Is Nothing) Then
          ' gestire l'eccezione
+         EventClass.ChiudiWinDiAttesa()
          MessageBox.Show(e.Error.Message)
       Else
          Dim Lista() As String = Split(CType(e.Result, String), Chr(20))

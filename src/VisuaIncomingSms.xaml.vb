@@ -252,6 +252,7 @@ Public Class VisuaIncomingSms
 
     Private Sub cancellaSmsBackground_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles cancellaSmsBackground.RunWorkerCompleted
         If (e.Error IsNot Nothing) Then
+            EventClass.ChiudiWinDiAttesa()
             System.Windows.MessageBox.Show(e.Error.Message)
         Else
             Dim arrRisp() As String = Split(e.Result, Chr(20))
@@ -259,6 +260,7 @@ Public Class VisuaIncomingSms
 
             If arrRisp.Length < 2 Then
                 Try
+                    EventClass.ChiudiWinDiAttesa()
                     Dim myMsg As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Server Connection Error"
                     myMsg.ShowDialog()

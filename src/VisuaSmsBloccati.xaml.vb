@@ -162,6 +162,7 @@ Public Class VisuaSmsBloccati
     Private Sub backgroundWorker1_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles backgroundWorker1.RunWorkerCompleted
 
         If e.Error IsNot Nothing Then
+            EventClass.ChiudiWinDiAttesa()
             MessageBox.Show(e.Error.Message)
         Else
 
@@ -169,7 +170,7 @@ Public Class VisuaSmsBloccati
             myArr = Split(e.Result, Chr(20))
             If myArr.Length < 2 Then
                 Try
-
+                    EventClass.ChiudiWinDiAttesa()
                     Dim a As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Server Connection Error"
                     a.ShowDialog()
@@ -429,6 +430,7 @@ Public Class VisuaSmsBloccati
 
     Private Sub cancellaSmsBackground_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs) Handles cancellaSmsBackground.RunWorkerCompleted
         If e.Error IsNot Nothing Then
+            EventClass.ChiudiWinDiAttesa()
             MessageBox.Show(e.Error.Message)
         Else
 
@@ -436,7 +438,7 @@ Public Class VisuaSmsBloccati
             myArr = Split(e.Result, Chr(20))
             If myArr.Length < 2 Then
                 Try
-
+                    EventClass.ChiudiWinDiAttesa()
                     Dim a As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Server Connection Error"
                     a.ShowDialog()
