@@ -135,7 +135,6 @@ Partial Public Class AddContattiPerInvio
             MsgBox(myException.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             Exit Sub
         End Try
-        Me.DialogResult = True
     End Sub
 
 

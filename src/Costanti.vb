@@ -62,7 +62,7 @@ Public Class Costanti
     Public Shared arrSmsInviatiDaTutti As New List(Of DatiSms)
 
     Public Const charactersAllowed As String = _
-        "ABCDEFGHIJKLMNOPQRSTUVXYZ" & _
+        "ABCDEFGHIJKLMNOPQRSTUVWXYZ" & _
         "abcdefghijklmnopqrstuvwxyz" & _
         "1234567890" & _
         "-."

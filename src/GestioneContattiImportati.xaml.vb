@@ -197,14 +197,18 @@ Public Class GestioneContattiImportati
 
             Dim StrPostData As String = "&UserName_DorveNix=" & CodificaCampo(My.Settings.NickName) & "&Password_DorveNix=" & CodificaCampo(My.Settings.Password) & "&NomeGruppo=" & CodificaCampo(Me.NomeGruppoDiLavoro) & "&ElencoContattiDaAggiungere=" & CodificaCampo(strElencoContattiGruppo)
             Dim stringa() As String = Split(PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/AggiungiContattiAGruppo.php", "POST", StrPostData), Chr(20))
+            ' On a failure the server stored nothing: the contacts just added to the group are taken
+            ' out again and the dialog closes with False.
             If stringa.Length < 2 Then
                 MyMsMsg1opzioni1Riga("Errore di connessione al server")
-                Me.DialogResult = True
+                Costanti.datiRubrica.Find(Function(g) g.NomeGruppo = Me.NomeGruppoDiLavoro).ElencoContatti.RemoveAll(Function(c) Me.ContattiAggiuntiAlGruppo.Contains(c))
+                Me.DialogResult = False
                 Exit Sub
             End If
             If stringa(1).ToLower = "errore" Then
                 MyMsMsg1opzioni1Riga(stringa(2))
-                Me.DialogResult = True
+                Costanti.datiRubrica.Find(Function(g) g.NomeGruppo = Me.NomeGruppoDiLavoro).ElencoContatti.RemoveAll(Function(c) Me.ContattiAggiuntiAlGruppo.Contains(c))
+                Me.DialogResult = False
                 Exit Sub
             End If
 

@@ -104,7 +104,7 @@ Partial Public Class GestioneGruppi
                 Carattere_in_modifica = TextBoxNuovoGruppo.Text.Substring(x, 1)
                 If Not "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(Carattere_in_modifica) Then
                     editString = editString.Replace(Carattere_in_modifica, String.Empty)
-                    numeroSvuotati = 1
+                    numeroSvuotati += 1
                 End If
             Next
             TextBoxNuovoGruppo.Text = editString

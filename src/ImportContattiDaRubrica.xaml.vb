@@ -55,6 +55,7 @@ Public Class ImportContattiDaRubrica
         ' Int(1.0)+1 = 2, and 25 give Int(2.4)+1 = 3. CInt alone would round 0.9 up and report 2
         ' pages for 10 groups.
         MAX_Pagine = CInt(Int((datiRubricaMenoGruppoScelto.Count - 1) / 10) + 1)
+        If MAX_Pagine < 1 Then MAX_Pagine = 1
         LabelPagina.Content = "Pagina " & PaginaCorrente.ToString & "/" & MAX_Pagine.ToString
 
         ' This also fills the page for the first time and hides the unused slots. Without it, all

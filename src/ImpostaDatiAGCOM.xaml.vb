@@ -17,9 +17,10 @@ Partial Public Class ImpostaDatiAGCOM
 
     ''' <summary>
     ''' These four fields are filled only by Window_Loaded, from reply fields 2 to 5. If loading
-    ''' fails they keep their defaults: Nothing for the strings and 0 for the limits.
+    ''' fails they keep their defaults: no allowed character, Nothing for the JSON and 0 for the
+    ''' limits.
     ''' </summary>
-    Dim ElencoCarUtilizzabiliPerMittente As String
+    Dim ElencoCarUtilizzabiliPerMittente As String = ""
     Dim MaxCarMittenteAlfa As Integer
     Dim MaxCarMittenteNumerico As Integer
     Dim DataAgcomInJson As String

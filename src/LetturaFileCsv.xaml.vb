@@ -36,9 +36,10 @@ Partial Public Class LetturaFileCsv : Inherits Window
                 If NomeFileCSV.EndsWith(".csv") = False Then
                     MyMsMsg1opzioni1Riga("The file format to be uploaded must be .csv")
                     Me.Close()
+                    Return
                 End If
                 If NomeFileCSV = "" Then Return
-                My.Computer.FileSystem.OpenTextFileReader(NomeFileCSV).ReadToEnd()
+                My.Computer.FileSystem.ReadAllText(NomeFileCSV)
                 Dim NumRows As Integer = 0
                 Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(NomeFileCSV)
                     MyReader.TextFieldType = Microsoft.VisualBasic.FileIO.FieldType.Delimited
@@ -135,7 +136,7 @@ Partial Public Class LetturaFileCsv : Inherits Window
                         For Each Riga In CurrentRow
                             If ComboBoxPhoneAddress.SelectedIndex = indiceColonna Then
                                 If Riga = "" Then
-                                    Continue For
+                                    Exit For
                                 End If
 
                                 Riga = CtrFormatoPhoneNumber(Riga)
@@ -175,7 +176,7 @@ Partial Public Class LetturaFileCsv : Inherits Window
                         Next
                     Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
                         MsgBox("Line " & ex.Message & "is not valid and will be skipped.")
-                        Exit Sub
+                        Continue While
                     End Try
                     ' Reset for each row, because Case matching relies on indice counting from 0
                     ' within the row.

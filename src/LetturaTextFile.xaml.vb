@@ -35,14 +35,15 @@ Public Class LetturaTextFile
             If arrLineaSemplice.Contains(",") Then
                 arrPN = Split(arrLineaSemplice, ",")
                 tmpPn = Trim(arrPN(0))
-                ' Every part after the first comma is rejoined untrimmed, so "3331234567, Rossi,
-                ' Mario" gives the name " Rossi, Mario".
+                ' Every part after the first comma is rejoined, then trimmed like the one-comma case,
+                ' so "3331234567, Rossi, Mario" gives the name "Rossi, Mario".
                 If arrPN.Count > 2 Then
                     tmpNomiativo = ""
                     For p As Integer = 1 To arrPN.Count - 1
                         tmpNomiativo = tmpNomiativo & arrPN(p)
                         If p < arrPN.Count - 1 Then tmpNomiativo = tmpNomiativo & ","
                     Next
+                    tmpNomiativo = Trim(tmpNomiativo)
                 Else
                     tmpNomiativo = Trim(arrPN(1))
                 End If

@@ -301,7 +301,7 @@ Public Class Registrazione
     Private Sub email_Copy_TextChanged(sender As Object, e As TextChangedEventArgs) Handles email_Copy.TextChanged
 
         Dim validCharacter As String
-        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890@."
+        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890@.-_"
 
         Dim textHolder As String
         textHolder = Me.email_Copy.Text
@@ -328,7 +328,7 @@ Public Class Registrazione
     Private Sub TextBoxEmail_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxEmail.TextChanged
 
         Dim validCharacter As String
-        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890@."
+        validCharacter = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890@.-_"
 
         Dim textHolder As String
         textHolder = Me.TextBoxEmail.Text

@@ -36,6 +36,7 @@ Public Class SelezionaAlias
                     Exit Sub
                 End Try
                 Me.DialogResult = False
+                Exit Sub
             End If
             If ParteDestra.ToLower = "ok" Then
                 MittentePersonalizzatoAttuale = str(2)

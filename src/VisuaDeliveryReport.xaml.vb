@@ -413,6 +413,5 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
 
 
    Private Sub ListView1_MouseLeftButtonDown(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles ListView1.MouseLeftButtonDown
-      MsgBox("ok")
    End Sub
 End Class

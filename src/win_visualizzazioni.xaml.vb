@@ -115,7 +115,6 @@ Partial Public Class WinVisualizzazioni
                     If arrDatiIncomingSms.Count = 0 Then
                         Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "No text message to be displayed"
-                        My.Settings.Messaggio1Riga = dati_restituiti(2)
                         Msg1OpzioneInternet1Riga.ShowDialog()
                     Else
                         Dim VisuaIncomingSms_Win As New VisuaIncomingSms
