@@ -23,7 +23,7 @@ Public Class CertificazioneCell
         Else
             Dim strarray As String = CallToPhp("https://sms-gateway.example/ControlPanelConBorsellino/CtrPanelCertificazionePin.php", "POST", "UserName=" & UserName & "&NumeroCellulare=" & NumeroCellulare & "&myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
 
-            myArray = Split(strarray, Chr(20))
+            myArray = Split(strarray, Costanti.Separatore1)
 
             If myArray.Length < 2 Then
                 Try

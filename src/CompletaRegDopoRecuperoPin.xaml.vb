@@ -20,7 +20,7 @@ Public Class CompletaRegDopoRecuperoPin
         Else
             Dim strarray As String = CallToPhp("https://sms-gateway.example/ControlPanelConBorsellino/CompletaRegDopoRecuperoPin.php", "POST", "myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
 
-            myArray = Split(strarray, Chr(20))
+            myArray = Split(strarray, Costanti.Separatore1)
 
             If myArray.Length < 2 Then
                 Try

@@ -183,7 +183,7 @@ Public Class GestioneContattiImportati
 
 
             'CREO LA STRINGA DEL GRUPPO DA INVIARE AL SERVER
-            Dim strElencoContattiGruppo As String = Chr(20)
+            Dim strElencoContattiGruppo As String = Costanti.Separatore1
             For i As Integer = 0 To Me.ContattiAggiuntiAlGruppo.Count - 1
                 Dim nominativo As String = Me.ContattiAggiuntiAlGruppo(i).Nominativo
                 If nominativo = "" Then
@@ -191,12 +191,12 @@ Public Class GestioneContattiImportati
                 End If
                 Dim phonenumber As String = Me.ContattiAggiuntiAlGruppo(i).PhoneNumber
                 phonenumber = phonenumber.Replace("+", "00")
-                strElencoContattiGruppo = strElencoContattiGruppo & Chr(19) & nominativo & Chr(19) & phonenumber & Chr(19) & Chr(20)
+                strElencoContattiGruppo = strElencoContattiGruppo & Costanti.Separatore2 & nominativo & Costanti.Separatore2 & phonenumber & Costanti.Separatore2 & Costanti.Separatore1
             Next
             'chiamo AggiungiContattiAGruppo.php sul server passando il nome del gruppo e l'elenco dei contatti
 
             Dim StrPostData As String = "&UserName_DorveNix=" & CodificaCampo(My.Settings.NickName) & "&Password_DorveNix=" & CodificaCampo(My.Settings.Password) & "&NomeGruppo=" & CodificaCampo(Me.NomeGruppoDiLavoro) & "&ElencoContattiDaAggiungere=" & CodificaCampo(strElencoContattiGruppo)
-            Dim stringa() As String = Split(PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/AggiungiContattiAGruppo.php", "POST", StrPostData), Chr(20))
+            Dim stringa() As String = Split(PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/AggiungiContattiAGruppo.php", "POST", StrPostData), Costanti.Separatore1)
             ' On a failure the server stored nothing: the contacts just added to the group are taken
             ' out again and the dialog closes with False.
             If stringa.Length < 2 Then

@@ -235,7 +235,7 @@ Partial Public Class GestioneGruppi
                     "&NuovoNomeGruppo=" + CodificaParametro(NuovoNomeGruppo) + _
                      "&VecchioNomeGruppo=" + CodificaParametro(VecchioNomeGruppo)
             ''envio dei dati al server
-            Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CambiaNomeGruppo.php", "POST", parameters), Chr(20))
+            Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CambiaNomeGruppo.php", "POST", parameters), Costanti.Separatore1)
             If risultato.Length < 2 Then
                 MyMsMsg1opzioni1Riga("Errore di connessione al server")
                 Exit Sub
@@ -306,7 +306,7 @@ Partial Public Class GestioneGruppi
             "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
              "&GruppoDaCancellare=" + CodificaParametro(NomeGruppoCancellato)
         ''envio dei dati al server
-        Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CancellaGruppo.php", "POST", parameters), Chr(20))
+        Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/CancellaGruppo.php", "POST", parameters), Costanti.Separatore1)
         If risultato.Length < 2 Then
             MyMsMsg1opzioni1Riga("Errore di connessione al server")
             Exit Sub
@@ -626,7 +626,7 @@ Partial Public Class GestioneGruppi
            "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
            "&NomeGruppo=" + CodificaParametro(NuovoNome)
         ''envio dei dati al server
-        Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/AggiungiGruppoContatti.php", "POST", parameters), Chr(20))
+        Dim risultato() As String = Split(PHP("https://pannello.example/TuaSimIta/ControlPanelConBorsellino/AggiungiGruppoContatti.php", "POST", parameters), Costanti.Separatore1)
         If risultato.Length < 2 Then
             MyMsMsg1opzioni1Riga("Errore di connessione al server")
             Exit Sub

@@ -32,7 +32,7 @@ Partial Public Class ImpostaDatiAGCOM
 
         Dim RispostaServer() As String
         'Leggiamo i dati 
-        RispostaServer = Split(PHP("https://portale.example/TuaSimIta/ControlPanelConBorsellino/GetAliasPerAgicom.php", "POST", "UserName=" & WebUtility.UrlEncode(My.Settings.NickName) & "&Password=" & WebUtility.UrlEncode(My.Settings.Password)), Chr(20))
+        RispostaServer = Split(PHP("https://portale.example/TuaSimIta/ControlPanelConBorsellino/GetAliasPerAgicom.php", "POST", "UserName=" & WebUtility.UrlEncode(My.Settings.NickName) & "&Password=" & WebUtility.UrlEncode(My.Settings.Password)), Costanti.Separatore1)
 
         ' PHP returns "ERROR" on any exception. That string holds no Chr(20), so Split gives one
         ' element and this branch reports a connection error.
@@ -396,7 +396,7 @@ Partial Public Class ImpostaDatiAGCOM
         ' myElencoAliasCorretto. They are the names the save endpoint receives.
         Dim dataToSend As String = "UserName=" & WebUtility.UrlEncode(My.Settings.NickName) & "&Password=" & WebUtility.UrlEncode(My.Settings.Password) & "&Denominazione=" & WebUtility.UrlEncode(MyDenominazione) & "&Indirizzo=" & WebUtility.UrlEncode(MyIndirizzo) & "&CAP=" & WebUtility.UrlEncode(MyCAP) & "&Citta=" & WebUtility.UrlEncode(MyCitta) & "&Provincia=" & WebUtility.UrlEncode(MyProvincia) & "&Nazione=" & WebUtility.UrlEncode(MyNazione) & "&PartitaIVA=" & WebUtility.UrlEncode(MyPartitaIVA) & "&CodiceFiscale=" & WebUtility.UrlEncode(MyCodiceFiscale) & "&Telefono=" & WebUtility.UrlEncode(MyTelefono) & "&Cellulare=" & WebUtility.UrlEncode(MyCellulare) & "&Email=" & WebUtility.UrlEncode(MyEmail) & "&Email_PEC=" & WebUtility.UrlEncode(MyEmailPEC) & "&SitoWeb=" & WebUtility.UrlEncode(MySitoWeb) & "&myElencoAliasCorretto=" & WebUtility.UrlEncode(ElencoAliasCorretto)
 
-        RispostaServer = Split(PHP("https://portale.example/TuaSimIta/ControlPanelConBorsellino/SetAliasPerAgicom.php", "POST", dataToSend), Chr(20))
+        RispostaServer = Split(PHP("https://portale.example/TuaSimIta/ControlPanelConBorsellino/SetAliasPerAgicom.php", "POST", dataToSend), Costanti.Separatore1)
         ''SETTTAGGIO DEI DATI#AGCOM  E FINE funzione per definizione dati da salvare sul DB
         If RispostaServer.Length < 2 Then
             Try

@@ -39,7 +39,7 @@ Public Class Login
             Dim User As String = TextBoxNickName.Text
             Dim Password As String = TextBoxPassword.Password
             Dim strDati As String()
-            strDati = Split(CallToPhp("https://panel.example/TuaSimIta/ControlPanelConBorsellino/CtrPanelLoginNuovo.php", "POST", "UserName=" & User & "&Password=" & Uri.EscapeDataString(Password)), Chr(20))
+            strDati = Split(CallToPhp("https://panel.example/TuaSimIta/ControlPanelConBorsellino/CtrPanelLoginNuovo.php", "POST", "UserName=" & User & "&Password=" & Uri.EscapeDataString(Password)), Costanti.Separatore1)
             Dim strRisFinal As String
             If strDati.Length < 2 Then
                 Try

@@ -87,7 +87,7 @@ Public Class MyRoutines
         Dim Rubrica As New List(Of DatiGruppi)
         For r As Integer = 2 To dati_restituiti.Length - 1
             If dati_restituiti(r) <> "" Then
-                Dim arrDati As String() = Split(dati_restituiti(r), Chr(19))
+                Dim arrDati As String() = Split(dati_restituiti(r), Costanti.Separatore2)
                 Dim Gruppo As DatiGruppi = Rubrica.Find(Function(g) g.NomeGruppo = arrDati(0))
                 If Gruppo Is Nothing Then
                     Gruppo = New DatiGruppi With {.NomeGruppo = arrDati(0)}
@@ -200,13 +200,13 @@ Partial Public Class MainWindow
             Destinatari.Add(Riga.Address)
         Next
         For Each Pacchetto As String In MyRoutines.PacchettiInvioSms(My.Settings.NickName, My.Settings.Password, TextBoxSms.Text, FinestraInvio.TipoDiContrattoUsato, FinestraInvio.OrarioDiInvio, Destinatari)
-            If Not RispostaOk(Split(PHP(Costanti.MyServer & "InvioSms.php", "POST", Pacchetto), Chr(20))) Then Exit Sub
+            If Not RispostaOk(Split(PHP(Costanti.MyServer & "InvioSms.php", "POST", Pacchetto), Costanti.Separatore1)) Then Exit Sub
         Next
         MyMsMsg1opzioni1Riga("Sms inviati a " & Destinatari.Count.ToString & " destinatari")
     End Sub
 
     Private Sub CaricaRubrica()
-        Dim dati_restituiti As String() = Split(PHP(Costanti.MyServer & "CaricaRubrica.php", "POST", "UserName_DorveNix=" & MyRoutines.CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & MyRoutines.CodificaParametro(My.Settings.Password)), Chr(20))
+        Dim dati_restituiti As String() = Split(PHP(Costanti.MyServer & "CaricaRubrica.php", "POST", "UserName_DorveNix=" & MyRoutines.CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & MyRoutines.CodificaParametro(My.Settings.Password)), Costanti.Separatore1)
         If RispostaOk(dati_restituiti) Then Costanti.datiRubrica = MyRoutines.LeggiRubrica(dati_restituiti)
     End Sub
 

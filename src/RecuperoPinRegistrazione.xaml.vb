@@ -44,7 +44,7 @@ Public Class RecuperoPinRegistrazione
         Dim numCelldaPin = Me.TextBoxNumCell.Text
         ' The reply is split on character code 20. The second field is the status and the third
         ' holds the message or result code. Field 0 is ignored.
-        Dim SplitResultado() As String = Split(CallToPhp("https://pin-service.example/TuaSimIta/ControlPanelConBorsellino/CtrPanelRecuperoPin.php", "POST", "NumeroCellulare=" & numCelldaPin & "&nomePiattaforma=" & Costanti.Piattaforma), Chr(20))
+        Dim SplitResultado() As String = Split(CallToPhp("https://pin-service.example/TuaSimIta/ControlPanelConBorsellino/CtrPanelRecuperoPin.php", "POST", "NumeroCellulare=" & numCelldaPin & "&nomePiattaforma=" & Costanti.Piattaforma), Costanti.Separatore1)
         ' Fewer than two fields means no usable reply. This includes the plain "ERROR" that
         ' CallToPhp returns on any failure.
         If SplitResultado.Length < 2 Then

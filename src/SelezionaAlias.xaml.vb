@@ -12,7 +12,7 @@ Public Class SelezionaAlias
         Dim ParteDestra As String
 
         Dim str() As String
-        str = Split(PHP("https://sms-gateway.example/TuaSimIta/ControlPanelConBorsellino/GetMittentePersonalizzatoAttuale.php", "POST", "UserName=" + WebUtility.UrlEncode(My.Settings.NickName) + "&Password=" + WebUtility.UrlEncode(My.Settings.Password)), Chr(20))
+        str = Split(PHP("https://sms-gateway.example/TuaSimIta/ControlPanelConBorsellino/GetMittentePersonalizzatoAttuale.php", "POST", "UserName=" + WebUtility.UrlEncode(My.Settings.NickName) + "&Password=" + WebUtility.UrlEncode(My.Settings.Password)), Costanti.Separatore1)
 
         If str.Length < 2 Then
             Try
@@ -370,7 +370,7 @@ Public Class SelezionaAlias
                 End Try
 
                 Dim str() As String
-                str = Split(PHP("https://sms-gateway.example/TuaSimIta/ControlPanelConBorsellino/SetNuovoAlias.php", "POST", "UserName=" + WebUtility.UrlEncode(My.Settings.NickName) + "&Password=" + WebUtility.UrlEncode(My.Settings.Password) + "&NuovoAlias=" + WebUtility.UrlEncode(scelta)), Chr(20))
+                str = Split(PHP("https://sms-gateway.example/TuaSimIta/ControlPanelConBorsellino/SetNuovoAlias.php", "POST", "UserName=" + WebUtility.UrlEncode(My.Settings.NickName) + "&Password=" + WebUtility.UrlEncode(My.Settings.Password) + "&NuovoAlias=" + WebUtility.UrlEncode(scelta)), Costanti.Separatore1)
                 If str.Length < 2 Then
                     Try
                         Dim Messaggio1Riga As New Msg1opzioni1Riga

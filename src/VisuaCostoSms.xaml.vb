@@ -52,7 +52,7 @@ Public Class VisuaCostoSms
 
         data = CStr(PHP("https://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) _
                        & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password)))
-        listino = Split(data, Chr(20))
+        listino = Split(data, Costanti.Separatore1)
         If listino.Length < 2 Then
             Try
                 Dim msg As New Msg1opzioni1Riga

@@ -177,7 +177,7 @@ Partial Public Class VisuaDelayedSms
 
                 Thread.Sleep(300)
 
-                Dim partiRisposta() As String = Split(rispostaServer, Chr(20))
+                Dim partiRisposta() As String = Split(rispostaServer, Costanti.Separatore1)
 
                 If partiRisposta.Length < 2 Then
 
@@ -212,7 +212,7 @@ Partial Public Class VisuaDelayedSms
             MessageBox.Show(e.Error.Message)
         Else
 
-            Dim partiRisposta() As String = Split(e.Result, Chr(20))
+            Dim partiRisposta() As String = Split(e.Result, Costanti.Separatore1)
 
             If partiRisposta.Length < 2 Then
                 Try
@@ -293,7 +293,7 @@ Partial Public Class VisuaDelayedSms
     Sub CaricaSmsDelayed()
         Dim risultato As String = PHP("https://smsgateway.example/panel/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         arrSmsInviatiDaTutti.Clear()
-        Dim partiRisultato() As String = Split(risultato, Chr(20))
+        Dim partiRisultato() As String = Split(risultato, Costanti.Separatore1)
 
         If partiRisultato.Length < 2 Then
 
@@ -315,7 +315,7 @@ Partial Public Class VisuaDelayedSms
                         Dim recipient As String
                         For i As Integer = 2 To partiRisultato.Count - 1
                             If partiRisultato(i) <> "" Then
-                                Dim split2() As String = Split(partiRisultato(i), Chr(19))
+                                Dim split2() As String = Split(partiRisultato(i), Costanti.Separatore2)
                                 Dim myDatiPresiDallArr As New DatiSms
                                 myDatiPresiDallArr.SenderId = split2(0)
                                 myDatiPresiDallArr.SmsText = split2(1)

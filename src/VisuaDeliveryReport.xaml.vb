@@ -250,7 +250,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
             listaId = ""
             Id = 0
             System.Threading.Thread.Sleep(300)
-            Dim Lista() As String = Split(GenerateHtmlPage, Chr(20))
+            Dim Lista() As String = Split(GenerateHtmlPage, Costanti.Separatore1)
             If Lista.Length < 2 Then
                e.Result = GenerateHtmlPage
                Exit Sub
@@ -275,7 +275,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          EventClass.ChiudiWinDiAttesa()
          MessageBox.Show(e.Error.Message)
       Else
-         Dim Lista() As String = Split(CType(e.Result, String), Chr(20))
+         Dim Lista() As String = Split(CType(e.Result, String), Costanti.Separatore1)
          If Lista.Length < 2 Then
             Try
                EventClass.ChiudiWinDiAttesa()
@@ -345,7 +345,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
       Dim GenerateHtmlPage As String = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password))
       ' carica la collection con tutti i dati
       Dim listaDati As New List(Of DatiDeliveryReport)
-      Dim lista() As String = Split(GenerateHtmlPage, Chr(20))
+      Dim lista() As String = Split(GenerateHtmlPage, Costanti.Separatore1)
 
       ' verifica che le info siano complete e nella sequenza voluta:  "ok < dati >"
       If lista.Length < 2 Then
@@ -362,7 +362,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
             If lista.Count > 2 Then
                For Ciclo As Integer = 2 To lista.Count - 1
                   If lista(Ciclo) <> "" Then
-                     Dim vociDati() As String = Split(lista(Ciclo), Chr(19))
+                     Dim vociDati() As String = Split(lista(Ciclo), Costanti.Separatore2)
                      Dim datoss As New DatiDeliveryReport
                      datoss.PhoneDestinatario = vociDati(0)
                      datoss.TestoSms = vociDati(1)

@@ -55,7 +55,7 @@ Public Class VisuaIncomingSms
                "&UserName_DorveNix=" + CodificaParametro(My.Settings.NickName) + "&Password_DorveNix=" + CodificaParametro(My.Settings.Password))
 
         arrDatiIncomingSms.Clear()
-        Dim arrRisp() As String = Split(risposta, Chr(20))
+        Dim arrRisp() As String = Split(risposta, Costanti.Separatore1)
 
         If arrRisp.Length < 2 Then
             Try
@@ -74,7 +74,7 @@ Public Class VisuaIncomingSms
                 If arrRisp.Count > 2 Then
                     For index = 2 To arrRisp.Count - 1
                         If arrRisp(index) = "" Then Continue For
-                        Dim arrInvio() As String = Split(arrRisp(index), Chr(19))
+                        Dim arrInvio() As String = Split(arrRisp(index), Costanti.Separatore2)
                         Dim mydatiSms As New DatiIncomingSms
                         mydatiSms.IdSms = arrInvio(0)
                         mydatiSms.Address = arrInvio(1)
@@ -227,7 +227,7 @@ Public Class VisuaIncomingSms
                 Messaggio = ""
                 myIndex = 0
                 Threading.Thread.Sleep(300)
-                Dim arrRisp() As String = Split(rispostaString, Chr(20))
+                Dim arrRisp() As String = Split(rispostaString, Costanti.Separatore1)
 
 
                 If arrRisp.Length < 2 Then
@@ -255,7 +255,7 @@ Public Class VisuaIncomingSms
             EventClass.ChiudiWinDiAttesa()
             System.Windows.MessageBox.Show(e.Error.Message)
         Else
-            Dim arrRisp() As String = Split(e.Result, Chr(20))
+            Dim arrRisp() As String = Split(e.Result, Costanti.Separatore1)
 
 
             If arrRisp.Length < 2 Then

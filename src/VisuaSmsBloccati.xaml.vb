@@ -134,7 +134,7 @@ Public Class VisuaSmsBloccati
                 ContaSms = 0
                 System.Threading.Thread.Sleep(300)
                 Dim Myarr As String()
-                Myarr = Split(ris, Chr(20))
+                Myarr = Split(ris, Costanti.Separatore1)
                 If Myarr.Length < 2 Then
                     e.Result = ris
                     Return
@@ -167,7 +167,7 @@ Public Class VisuaSmsBloccati
         Else
 
             Dim myArr As String()
-            myArr = Split(e.Result, Chr(20))
+            myArr = Split(e.Result, Costanti.Separatore1)
             If myArr.Length < 2 Then
                 Try
                     EventClass.ChiudiWinDiAttesa()
@@ -250,7 +250,7 @@ Public Class VisuaSmsBloccati
         Costanti.arrDatiSmsBlocked.Clear()
 
         Dim myArr As String()
-        myArr = Split(risu, Chr(20))
+        myArr = Split(risu, Costanti.Separatore1)
         If myArr.Length < 2 Then
             Try
                 Dim a As New Msg1opzioni1Riga
@@ -268,7 +268,7 @@ Public Class VisuaSmsBloccati
                         For k = 2 To myArr.Count - 1
                             If myArr(k) <> "" Then
                                 Dim mySmsBlocked As String()
-                                mySmsBlocked = Split(myArr(k), Chr(19))
+                                mySmsBlocked = Split(myArr(k), Costanti.Separatore2)
                                 Dim MyNew As New DatiSmsBlocked
                                 MyNew.IdSms = mySmsBlocked(0)
                                 MyNew.TextSms = mySmsBlocked(1)
@@ -403,7 +403,7 @@ Public Class VisuaSmsBloccati
                 ContaSms = 0
                 System.Threading.Thread.Sleep(300)
                 Dim Myarr As String()
-                Myarr = Split(risu, Chr(20))
+                Myarr = Split(risu, Costanti.Separatore1)
                 If Myarr.Length < 2 Then
                     e.Result = risu
                     Return
@@ -435,7 +435,7 @@ Public Class VisuaSmsBloccati
         Else
 
             Dim myArr As String()
-            myArr = Split(e.Result, Chr(20))
+            myArr = Split(e.Result, Costanti.Separatore1)
             If myArr.Length < 2 Then
                 Try
                     EventClass.ChiudiWinDiAttesa()

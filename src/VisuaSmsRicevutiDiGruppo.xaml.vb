@@ -136,7 +136,7 @@ Public Class VisuaSmsRicevutiDiGruppo
         result = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/VisuaSmsRicevuti.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
 
         arrDatiIncomingSms.Clear()
-        Dim arrDati() As String = Split(result, Chr(20))
+        Dim arrDati() As String = Split(result, Costanti.Separatore1)
         If (arrDati.Length < 2) Then
             Try
                 Dim w421 As New Msg1opzioni1Riga
@@ -153,7 +153,7 @@ Public Class VisuaSmsRicevutiDiGruppo
                 If (arrDati.Count > 2) Then
                     For i = 2 To arrDati.Count - 1
                         If (arrDati(i) <> "") Then
-                            Dim arrDatiSingoloIncomingSms() As String = Split(arrDati(i), Chr(19))
+                            Dim arrDatiSingoloIncomingSms() As String = Split(arrDati(i), Costanti.Separatore2)
                             Dim rowDati As New DatiIncomingSms
                             rowDati.IdSms = arrDatiSingoloIncomingSms(0)
                             rowDati.Address = arrDatiSingoloIncomingSms(1)
@@ -283,7 +283,7 @@ Public Class VisuaSmsRicevutiDiGruppo
                 datiDaInviareASpeed = ""
                 contatore = 0
                 Thread.Sleep(300)
-                Dim arrDati() As String = Split(retString, Chr(20))
+                Dim arrDati() As String = Split(retString, Costanti.Separatore1)
                 If (arrDati.Length < 2) Then
                     e.Result = retString
                     Exit Sub
@@ -309,7 +309,7 @@ Public Class VisuaSmsRicevutiDiGruppo
             EventClass.ChiudiWinDiAttesa()
             MessageBox.Show(e.Error.Message)
         Else
-            Dim arrDati() As String = Split(e.Result, Chr(20))
+            Dim arrDati() As String = Split(e.Result, Costanti.Separatore1)
             If (arrDati.Length < 2) Then
                 Try
                     EventClass.ChiudiWinDiAttesa()

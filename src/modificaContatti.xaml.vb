@@ -49,7 +49,7 @@ Partial Public Class modificaContatti
         Dim PostDataString As String = "&UserName_DorveNix=" + CodificaCampo(My.Settings.NickName) + "&Password_DorveNix=" + CodificaCampo(My.Settings.Password) + "&NomeGruppo=" + CodificaCampo(NomeGruppoDiLavoro) + "&PhoneNumberDaCancellare=" + CodificaCampo(CellulareDaCancellare2)
         Dim MyPhpAnswerString As String = PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/CancellaContattoDaGruppo.php", "POST", PostDataString)
 
-        Dim s As String() = Split(MyPhpAnswerString, Chr(20))
+        Dim s As String() = Split(MyPhpAnswerString, Costanti.Separatore1)
         If s.Length < 2 Then
             Me.MyMsMsg1opzioni1Riga("Errore di connessione al server")
             Me.DialogResult = True     'chiudo la finestra
@@ -122,7 +122,7 @@ Partial Public Class modificaContatti
         Dim MyPhpAnswerString As String = PHP("https://sms-service.example/TuaSimIta/ControlPanelConBorsellino/ModificaContatto.php", "POST", PostDataString)
 
 
-        Dim s As String() = Split(MyPhpAnswerString, Chr(20))
+        Dim s As String() = Split(MyPhpAnswerString, Costanti.Separatore1)
         If s.Length < 2 Then
             Me.MyMsMsg1opzioni1Riga("Errore di connessione al server")
             Me.DialogResult = True     'chiudo la finestra

@@ -72,7 +72,7 @@ Partial Public Class WinVisualizzazioni
         ' Reply layout: pieces are split on Chr(20). Piece 0 is not read, piece 1 is the status,
         ' and pieces from 2 on are records whose fields are split on Chr(19). For example "x" &
         ' Chr(20) & "ok" & Chr(20) & "r1" gives three pieces and one record.
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
 
         ' Fewer than two pieces means there is no status field. This covers an empty body and the
         ' "ERROR" returned by PHP.
@@ -98,7 +98,7 @@ Partial Public Class WinVisualizzazioni
                                 ' Each record needs four fields. A shorter one throws inside the
                                 ' loop, the empty Catch then ends parsing, and records added
                                 ' before it stay in the list.
-                                Dim arrDati As String() = Split(dati_restituiti(r), Chr(19))
+                                Dim arrDati As String() = Split(dati_restituiti(r), Costanti.Separatore2)
                                 Dim datiIcomSms As New DatiIncomingSms
                                 ' Record fields: 0 text, 1 address, 2 arrival time, 3 id.
                                 datiIcomSms.TextSms = arrDati(0)
@@ -150,7 +150,7 @@ Partial Public Class WinVisualizzazioni
         Costanti.arrDatiAcquisti.Clear()
         ' The shared list was cleared before this check, so a repeated click never appends to
         ' older results and a failed fetch leaves it empty.
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then
             Try
@@ -168,7 +168,7 @@ Partial Public Class WinVisualizzazioni
                     If dati_restituiti.Count > 2 Then
                         For r As Integer = 2 To dati_restituiti.Count - 1
                             If dati_restituiti(r) <> "" Then
-                                Dim arrDati As String() = Split(dati_restituiti(r), Chr(19))
+                                Dim arrDati As String() = Split(dati_restituiti(r), Costanti.Separatore2)
                                 Dim datiAcquisti As New DatiAcquisti
                                 ' Record fields: 0 amount, 1 purchase time. A record with one
                                 ' field ends parsing.
@@ -224,7 +224,7 @@ Partial Public Class WinVisualizzazioni
         ' Cleared before parsing, even when the reply then turns out to be an error, so a failed
         ' fetch leaves the list empty.
         Costanti.arrSmsInviatiDaTutti.Clear()
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
         ' Same reply layout and length check as the other views.
         If dati_restituiti.Length < 2 Then
             Try
@@ -242,7 +242,7 @@ Partial Public Class WinVisualizzazioni
                     If dati_restituiti.Count > 2 Then
                         For r As Integer = 2 To dati_restituiti.Count - 1
                             If dati_restituiti(r) <> "" Then
-                                Dim arrDati As String() = Split(dati_restituiti(r), Chr(19))
+                                Dim arrDati As String() = Split(dati_restituiti(r), Costanti.Separatore2)
                                 ' Record fields: 0 sender id, 1 text, 2 recipient, 3 send time, 4
                                 ' id. Here the time comes before the id.
                                 Dim DatiInviati As New DatiSms
@@ -317,7 +317,7 @@ Partial Public Class WinVisualizzazioni
         Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaSmsBloccati.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         '___________________________________________PARTE CHE VISUALIZZA I DATI__________________________________________________________________
         Costanti.arrDatiSmsBlocked.Clear()
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then
             Try
@@ -335,7 +335,7 @@ Partial Public Class WinVisualizzazioni
                     If dati_restituiti.Count > 2 Then
                         For r As Integer = 2 To dati_restituiti.Count - 1
                             If dati_restituiti(r) <> "" Then
-                                Dim arrDati As String() = Split(dati_restituiti(r), Chr(19))
+                                Dim arrDati As String() = Split(dati_restituiti(r), Costanti.Separatore2)
                                 ' Record fields: 0 id, 1 text, 2 address, 3 send attempts, 4 error
                                 ' type. Here the id comes first, unlike the other lists.
                                 Dim BlockedSms As New DatiSmsBlocked
@@ -398,7 +398,7 @@ Partial Public Class WinVisualizzazioni
         VisualizzaConnectedMobiles(htmlcode)
     End Sub
     Private Sub VisualizzaConnectedMobiles(ByVal htmlcode As String)
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
         If dati_restituiti.Length < 2 Then
             Try
                 Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
@@ -487,7 +487,7 @@ Partial Public Class WinVisualizzazioni
         Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         '___________________________________________PARTE CHE VISUALIZZA I DATI__________________________________________________________________
         Dim listDeliveryReport As New List(Of DatiDeliveryReport)
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then
             Try
@@ -507,7 +507,7 @@ Partial Public Class WinVisualizzazioni
                             If dati_restituiti(r) <> "" Then
                                 ' Seven fields per record: phone, text, send result, error type,
                                 ' send time, report time, id. A shorter record ends parsing.
-                                Dim arrDati As String() = Split(dati_restituiti(r), Chr(19))
+                                Dim arrDati As String() = Split(dati_restituiti(r), Costanti.Separatore2)
                                 Dim datiDeliveryReport As New DatiDeliveryReport
                                 datiDeliveryReport.PhoneDestinatario = arrDati(0)
                                 datiDeliveryReport.TestoSms = arrDati(1)
@@ -600,7 +600,7 @@ Partial Public Class WinVisualizzazioni
         VisualizzaSmsInviatiNelMese(htmlcode)
     End Sub
     Private Sub VisualizzaSmsInviatiNelMese(ByVal htmlcode As String)
-        Dim dati_restituiti As String() = Split(htmlcode, Chr(20))
+        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then          'controllo se il numero di dati restituiti è maggiore di 1
             Try
