@@ -101,8 +101,8 @@ Partial Public Class AddContattiPerInvio
         End Try
         If myLettoreTestoManuale.DialogResult = True Then
             ' Anything over 100000 numbers is rejected as a whole, and nothing is loaded.
-            If myLettoreTestoManuale.arrPhoneAddress.Count > 100000 Then
-                Dim myOneLine As String = "Numero eccessivo di Contatti caricati (>" & (100000).ToString & ")"
+            If myLettoreTestoManuale.arrPhoneAddress.Count > Costanti.Num_MAX_Contatti Then
+                Dim myOneLine As String = "Numero eccessivo di Contatti caricati (>" & Costanti.Num_MAX_Contatti.ToString & ")"
                 Me.MyMsMsg1opzioni1Riga(myOneLine)
                 Me.DialogResult = False
                 Exit Sub

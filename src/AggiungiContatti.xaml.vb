@@ -22,7 +22,7 @@ Public Class AggiungiContatti
     ''' <summary>
     ''' Same text as the OperazioneDaFare value passed to GestioneContattiImportati.
     ''' </summary>
-    Public Const g As String = "AggiungiContatti"
+    Public Const AggiungiContatti As String = "AggiungiContatti"
     Public Const ModificaContatti As String = "ModificaContatti"
     Public Const CancellaContatti As String = "CancellaContatti"
 
@@ -66,7 +66,7 @@ Public Class AggiungiContatti
             'Continua l'aggiunta dei Contatti al database
             Try
                 Dim GestioneContattiImportati As New GestioneContattiImportati
-                GestioneContattiImportati.OperazioneDaFare = "AggiungiContatti"
+                GestioneContattiImportati.OperazioneDaFare = AggiungiContatti
                 GestioneContattiImportati.ElencoContatti = Me.myContatti
                 GestioneContattiImportati.NomeGruppoDiLavoro = Me.NomeGruppoDiLavoro
                 GestioneContattiImportati.ShowDialog()
@@ -101,8 +101,8 @@ Public Class AggiungiContatti
                 Return
             End If
             ' The limit is strict: exactly 100000 contacts are accepted, 100001 are rejected.
-            If FormTF.arrPhoneAddress.Count > 100000 Then
-                MyMsMsg1opzioni1Riga("Numero eccessivo di Contatti caricati (>" & (100000).ToString & ")")
+            If FormTF.arrPhoneAddress.Count > Costanti.Num_MAX_Contatti Then
+                MyMsMsg1opzioni1Riga("Numero eccessivo di Contatti caricati (>" & Costanti.Num_MAX_Contatti.ToString & ")")
                 Me.DialogResult = False
                 Return
             End If
@@ -110,7 +110,7 @@ Public Class AggiungiContatti
             'Continua l'aggiunta dei Contatti al database
             Try
                 Dim GestioneContattiImportati As New GestioneContattiImportati
-                GestioneContattiImportati.OperazioneDaFare = "AggiungiContatti"
+                GestioneContattiImportati.OperazioneDaFare = AggiungiContatti
                 GestioneContattiImportati.ElencoContatti = Me.myContatti
                 GestioneContattiImportati.NomeGruppoDiLavoro = Me.NomeGruppoDiLavoro
                 GestioneContattiImportati.ShowDialog()
@@ -146,8 +146,8 @@ Public Class AggiungiContatti
 
                 ' Checked on the raw row count before invalid numbers are dropped, so rows that
                 ' will be skipped still count.
-                If FormF.arrPhoneAddress.Count > 100000 Then
-                    MyMsMsg1opzioni1Riga("Numero eccessivo di Contatti caricati (>" & (100000).ToString & ")")
+                If FormF.arrPhoneAddress.Count > Costanti.Num_MAX_Contatti Then
+                    MyMsMsg1opzioni1Riga("Numero eccessivo di Contatti caricati (>" & Costanti.Num_MAX_Contatti.ToString & ")")
                     Me.DialogResult = False
                     Return
                 End If
@@ -177,7 +177,7 @@ Public Class AggiungiContatti
                 'Continua l'aggiunta dei Contatti al database
                 Try
                     Dim GestioneContattiImportati As New GestioneContattiImportati
-                    GestioneContattiImportati.OperazioneDaFare = "AggiungiContatti"
+                    GestioneContattiImportati.OperazioneDaFare = AggiungiContatti
                     GestioneContattiImportati.ElencoContatti = ElencoContatti
                     GestioneContattiImportati.NomeGruppoDiLavoro = Me.NomeGruppoDiLavoro
                     GestioneContattiImportati.ShowDialog()

@@ -102,7 +102,7 @@ Partial Public Class GestioneGruppi
             IndiceCarattere = TextBoxNuovoGruppo.SelectionStart
             For x = 0 To TextBoxNuovoGruppo.Text.Length - 1
                 Carattere_in_modifica = TextBoxNuovoGruppo.Text.Substring(x, 1)
-                If Not "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(Carattere_in_modifica) Then
+                If Not Costanti.charactersAllowed.Contains(Carattere_in_modifica) Then
                     editString = editString.Replace(Carattere_in_modifica, String.Empty)
                     numeroSvuotati += 1
                 End If
@@ -615,7 +615,7 @@ Partial Public Class GestioneGruppi
             Msg.ShowDialog()
             Exit Sub
         End If
-        If datiRubrica.Count >= 100 Then
+        If datiRubrica.Count >= Costanti.Num_MAX_GruppiDiContatti Then
             Dim Msg As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Non puoi creare altri Gruppi di Contatti"
             Msg.ShowDialog()

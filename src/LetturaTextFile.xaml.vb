@@ -27,7 +27,7 @@ Public Class LetturaTextFile
         arrLines = strPhoneNumberList.Split(New Char() {CChar(vbCr)}, StringSplitOptions.RemoveEmptyEntries)
         ' The limit counts lines before blank ones are skipped. When it is exceeded nothing is
         ' imported and the window stays open.
-        If arrLines.Count > 100000 Then MyMsMsg1opzioni1Riga("Contacts NOT uploaded. Greater than " & CStr(100000)) : Exit Sub
+        If arrLines.Count > Costanti.Num_MAX_Contatti Then MyMsMsg1opzioni1Riga("Contacts NOT uploaded. Greater than " & CStr(Costanti.Num_MAX_Contatti)) : Exit Sub
         tmpNomiativo = "" : tmpPn = ""
         For ctr = 0 To arrLines.Count - 1
             arrLineaSemplice = arrLines(ctr).Trim()

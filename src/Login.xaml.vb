@@ -184,7 +184,7 @@ Public Class Login
             Dim newPos As Integer = 0
             For i As Integer = 0 To TextBoxNickName.Text.Length - 1
                 temp = TextBoxNickName.Text.Substring(i, 1)
-                If "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-." _
+                If Costanti.charactersAllowed _
                 .Contains(temp) = False Then
                     'String.Replace returns a *new* string
                     bl = bl.Replace(temp, String.Empty)

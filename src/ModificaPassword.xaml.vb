@@ -17,7 +17,7 @@ Public Partial Class ModificaPassword
         Dim movedCaret As Integer = 0
         For stringPosition As Integer = 0 To TextBoxNuovaPassword.Text.Length - 1
             charText = TextBoxNuovaPassword.Text.Substring(stringPosition, 1)
-            If "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(charText) = False Then
+            If Costanti.charactersAllowed.Contains(charText) = False Then
                 newText = newText.Replace(charText, String.Empty)
                 movedCaret += 1
             End If
@@ -167,7 +167,7 @@ Public Partial Class ModificaPassword
         Dim movedCaret As Integer = 0
         For stringPosition As Integer = 0 To TextBoxPassword.Text.Length - 1
             charText = TextBoxPassword.Text.Substring(stringPosition, 1)
-            If "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(charText) = False Then
+            If Costanti.charactersAllowed.Contains(charText) = False Then
                 newText = newText.Replace(charText, String.Empty)
                 movedCaret += 1
             End If

@@ -17,7 +17,7 @@ Public Class Registrazione
 
         For counter As Integer = 0 To TextBoxUserName.Text.Length - 1
             progressiveNumber = TextBoxUserName.Text.Substring(counter, 1)
-            If Not "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(progressiveNumber) Then
+            If Not Costanti.charactersAllowed.Contains(progressiveNumber) Then
                 textHolder = textHolder.Replace(progressiveNumber, String.Empty)
                 removalCount += 1
             End If
@@ -43,7 +43,7 @@ Public Class Registrazione
 
         For counter As Integer = 0 To TextBoxPassword.Text.Length - 1
             progressiveNumber = TextBoxPassword.Text.Substring(counter, 1)
-            If Not "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-.".Contains(progressiveNumber) Then
+            If Not Costanti.charactersAllowed.Contains(progressiveNumber) Then
                 textHolder = textHolder.Replace(progressiveNumber, String.Empty)
                 removalCount += 1
             End If

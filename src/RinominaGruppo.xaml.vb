@@ -50,7 +50,7 @@ Partial Public Class RinominaGruppo
             test = TextBoxNuovoNome.Text.Substring(i, 1)
             ' This list is narrower than the contact-name filter: it has no space and no accented
             ' letters.
-            If "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz1234567890-." _
+            If Costanti.charactersAllowed _
             .Contains(test) = False Then
                 temp = temp.Replace(test, String.Empty)
                 numberRemoved += 1

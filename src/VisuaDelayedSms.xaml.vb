@@ -166,7 +166,7 @@ Partial Public Class VisuaDelayedSms
 
             myStrInvio = myStrInvio & "&IdSmsKey_" & num.ToString & "=" & S
             num += 1
-            If num >= 300 Then
+            If num >= Costanti.NumSmsPacchettoPOST Then
                 myStrInvio = "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & num.ToString & myStrInvio
 
                 rispostaServer = PHP("https://smsgateway.example/panel/CancellaSmsDelayed.php", "POST", myStrInvio)

@@ -243,7 +243,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          idd = Me.ListaIdSmsDaInviare_PerBackGrownd(Ciclo)
          listaId &= "&IdSmsKey_" & Id.ToString & "=" & CodificaValore(idd)
          Id += 1
-         If Id >= 300 Then
+         If Id >= Costanti.NumSmsPacchettoPOST Then
             ' legge dalla pagina Php le info
             listaId = "UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & Id.ToString & listaId
             GenerateHtmlPage = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)

@@ -219,7 +219,7 @@ Public Class VisuaIncomingSms
             Messaggio = Messaggio + "&IdSmsKey_" + myIndex.ToString + "=" + myIdSms
             myIndex = myIndex + 1
 
-            If myIndex >= 300 Then
+            If myIndex >= Costanti.NumSmsPacchettoPOST Then
                 Messaggio = "UserName_DorveNix=" + CodificaParametro(My.Settings.NickName) + _
                              "&Password_DorveNix=" + CodificaParametro(My.Settings.Password) + _
                              "&NumIdSmsInviati_DorveNix=" + myIndex.ToString + Messaggio

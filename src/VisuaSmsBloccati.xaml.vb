@@ -126,7 +126,7 @@ Public Class VisuaSmsBloccati
 
             ContaSms = ContaSms + 1
 
-            If (ContaSms >= 300) Then
+            If (ContaSms >= Costanti.NumSmsPacchettoPOST) Then
 
                 data = "UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")) & "&" & "NumIdSmsInviati_DorveNix=" & ContaSms.ToString & data
                 ris = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/AzzeraNumTentativi.php", "POST", data)
@@ -395,7 +395,7 @@ Public Class VisuaSmsBloccati
 
             ContaSms = ContaSms + 1
 
-            If (ContaSms >= 300) Then
+            If (ContaSms >= Costanti.NumSmsPacchettoPOST) Then
 
                 data = "UserName_DorveNix=" & Uri.EscapeDataString(If(My.Settings.NickName, "")) & "&Password_DorveNix=" & Uri.EscapeDataString(If(My.Settings.Password, "")) & "&" & "NumIdSmsInviati_DorveNix=" & ContaSms.ToString & data
                 risu = PHP("https://service-host.example/TuaSimIta/ControlPanelConBorsellino/CancellaSmsBlocked.php", "POST", data)

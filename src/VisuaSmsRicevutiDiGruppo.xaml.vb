@@ -277,7 +277,7 @@ Public Class VisuaSmsRicevutiDiGruppo
             value = ListaIdSmsDaInviare_PerBackGrownd.Item(i)
             datiDaInviareASpeed = datiDaInviareASpeed & "&IdSmsKey_" & contatore.ToString() & "=" & value
             contatore += 1
-            If (contatore >= 300) Then
+            If (contatore >= Costanti.NumSmsPacchettoPOST) Then
                 datiDaInviareASpeed = ("UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & contatore.ToString()) & datiDaInviareASpeed
                 retString = PHP("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/CancellaIncomingSms.php", "POST", datiDaInviareASpeed)
                 datiDaInviareASpeed = ""
