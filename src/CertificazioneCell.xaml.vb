@@ -103,8 +103,8 @@ Public Class CertificazioneCell
     End Sub
 
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim mytext As String = "I Dati immessi sono stati registrati nel nostro archivio." & Chr(13) & "Fra pochi istanti arriverà al tuo cellulare un SMS con un codice PIN." & Chr(13) & "Per certificare la correttezza del numero di cellulare da te immesso, dovrai inserire nella casella di input "
-        mytext = mytext & "sottostante, il codice PIN che ti è stato inviato " & Chr(13) & Chr(13)
+        Dim mytext As String = "I Dati immessi sono stati registrati nel nostro archivio." & vbCr & "Fra pochi istanti arriverà al tuo cellulare un SMS con un codice PIN." & vbCr & "Per certificare la correttezza del numero di cellulare da te immesso, dovrai inserire nella casella di input "
+        mytext = mytext & "sottostante, il codice PIN che ti è stato inviato " & vbCr & vbCr
         mytext = mytext & "Se non completi questa certificazione, l'account immesso NON potrà essere usato"
         textBox.Text = mytext
         TextBoxPIN.Focus()

@@ -101,7 +101,7 @@ Public Class CompletaRegDopoRecuperoPin
 
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim mytext As String = "Per completare la registrazione dovrai inserire nella casella di input "
-        mytext = mytext & "sottostante, il codice PIN che ti è stato inviato " & Chr(13) & Chr(13)
+        mytext = mytext & "sottostante, il codice PIN che ti è stato inviato " & vbCr & vbCr
 
         textBox.Text = mytext
         TextBoxPIN.Focus()

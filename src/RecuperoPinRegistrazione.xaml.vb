@@ -9,8 +9,8 @@ Imports System.IO
 Public Class RecuperoPinRegistrazione
 
     Private Sub Window_Loaded(sender As Object, e As RoutedEventArgs)
-        Dim messaggio As String = "Il recupero del PIN per la certificazione del cellulare è utile solo nel caso Tu abbia smarrito quello che ti è stato inviato senza aver prima completato l'operazione di registrazione." & Chr(13)
-        messaggio = messaggio + "Senza questo PIN infatti non potresti più registrarti con lo stesso UserName e lo stesso numero di cellulare usato durante la prima registrazione." & Chr(13)
+        Dim messaggio As String = "Il recupero del PIN per la certificazione del cellulare è utile solo nel caso Tu abbia smarrito quello che ti è stato inviato senza aver prima completato l'operazione di registrazione." & vbCr
+        messaggio = messaggio + "Senza questo PIN infatti non potresti più registrarti con lo stesso UserName e lo stesso numero di cellulare usato durante la prima registrazione." & vbCr
         messaggio = messaggio + "Inserisci il Tuo numero di cellulare nella casella sottostante e ti verrà nuovamente inviato il codice PIN che ti permetterà di completare la tua registrazione"
         Me.textBox.Text = messaggio
         Me.TextBoxNumCell.Focus()

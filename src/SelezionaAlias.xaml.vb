@@ -59,7 +59,7 @@ Public Class SelezionaAlias
             Else
                 Dim separators As Char() = New Char() {","}
                 ElencoAliasDisponibili = Trim(ElencoAliasDisponibili)
-                ElencoAliasDisponibili = ElencoAliasDisponibili.Replace(Chr(10), String.Empty)
+                ElencoAliasDisponibili = ElencoAliasDisponibili.Replace(vbLf, String.Empty)
                 Dim Alias_() As String = ElencoAliasDisponibili.Split(separators, StringSplitOptions.RemoveEmptyEntries)
                 Dim n As Integer = Alias_.Count
                 If n > 10 Then n = 10

@@ -91,9 +91,9 @@ Public Class VisuaCostoSms
                     Exit Sub
                 End Try
             End If
-            textBox.Text = ("NOTE:" & Chr(13) & Chr(10))
-            textBox.Text = textBox.Text & ("*  Il consumo degli sms 'TuaSim' viene considerato come uso personale se non supera " & sogliaSms & " sms/mese." & Chr(13) & Chr(10))
-            textBox.Text = textBox.Text & ("   Verrà addebitato un costo solamente per gli sms che superano tale soglia." & Chr(13) & Chr(10))
+            textBox.Text = ("NOTE:" & vbCrLf)
+            textBox.Text = textBox.Text & ("*  Il consumo degli sms 'TuaSim' viene considerato come uso personale se non supera " & sogliaSms & " sms/mese." & vbCrLf)
+            textBox.Text = textBox.Text & ("   Verrà addebitato un costo solamente per gli sms che superano tale soglia." & vbCrLf)
         End If
     End Sub
 

@@ -25,8 +25,8 @@ Public Class VisuaIncomingSms
             Dim myDatiDaAggiungere As New DatiIncomingSms
             myDatiDaAggiungere = arrDatiIncomingSms.ElementAt(I)
             myDatiDaAggiungere.TextSms = Strings.Left(myDatiDaAggiungere.TextSms, 1000)
-            myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(Chr(13) + Chr(10), " ")
-            myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(Chr(10), " ")
+            myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbCrLf, " ")
+            myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbLf, " ")
             Dim asciiCode As Byte
             Dim myByteStr() As Byte = Nothing
             ReDim myByteStr(myDatiDaAggiungere.TextSms.Length - 1)
@@ -281,8 +281,8 @@ Public Class VisuaIncomingSms
                         Dim myDatiDaAggiungere As New DatiIncomingSms
                         myDatiDaAggiungere = arrDatiIncomingSms.ElementAt(I)
                         myDatiDaAggiungere.TextSms = Strings.Left(myDatiDaAggiungere.TextSms, 1000)
-                        myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(Chr(13) + Chr(10), " ")
-                        myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(Chr(10), " ")
+                        myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbCrLf, " ")
+                        myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbLf, " ")
                         Dim asciiCode As Byte
                         Dim myByteStr() As Byte = Nothing
                         ReDim myByteStr(myDatiDaAggiungere.TextSms.Length - 1)

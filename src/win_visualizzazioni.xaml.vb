@@ -432,9 +432,9 @@ Partial Public Class WinVisualizzazioni
             ' with it.
             Msg1OpzioneInternet1RigaMULTI.Owner = Me
             Try
-                ' Chr(13) ends each line of the multi-line message.
-                My.Settings.Messaggio1Riga = "Ci sono stati problemi con la registrazione del tuo account." & Chr(13)
-                My.Settings.Messaggio1Riga = My.Settings.Messaggio1Riga & "L'unica soluzione è creare un nuovo account" & Chr(13)
+                ' vbCr ends each line of the multi-line message.
+                My.Settings.Messaggio1Riga = "Ci sono stati problemi con la registrazione del tuo account." & vbCr
+                My.Settings.Messaggio1Riga = My.Settings.Messaggio1Riga & "L'unica soluzione è creare un nuovo account" & vbCr
                 Msg1OpzioneInternet1RigaMULTI.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
