@@ -156,7 +156,6 @@ Public Class CertificazioneCell
             Return retorno
 
         Catch ex As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
     End Function

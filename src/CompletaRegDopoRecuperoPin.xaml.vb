@@ -153,7 +153,6 @@ Public Class CompletaRegDopoRecuperoPin
             Return retorno
 
         Catch ex As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
     End Function

@@ -232,9 +232,8 @@ Public Class GestioneContattiImportati
             Dim request As WebRequest = Net.WebRequest.Create(url)
             request.Method = method
 
-            Dim postData As String = data
 
-            Dim byteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(postData)
+            Dim byteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(data)
 
             request.ContentType = "application/x-www-form-urlencoded"
 
@@ -266,7 +265,6 @@ Public Class GestioneContattiImportati
             PHP = responseFromServer
 
         Catch ex As Exception
-            ErrorToString()
             PHP = "ERROR"
             Exit Function
         End Try

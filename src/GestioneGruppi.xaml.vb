@@ -689,8 +689,7 @@ Partial Public Class GestioneGruppi
         Try
             Dim request As WebRequest = WebRequest.Create(url)
             request.Method = method
-            Dim postData As String = data
-            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(postData)
+            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(data)
             request.ContentType = "application/x-www-form-urlencoded"
             request.ContentLength = byteArray.Length
             Dim dataStream As Stream = request.GetRequestStream()
@@ -705,7 +704,6 @@ Partial Public Class GestioneGruppi
             response.Close()
             PHP = responseFromServer
         Catch ex As Exception
-            ErrorToString()
             PHP = "ERROR"
         End Try
     End Function

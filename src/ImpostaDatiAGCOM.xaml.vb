@@ -456,8 +456,7 @@ Partial Public Class ImpostaDatiAGCOM
         Try
             Dim Richiesta As WebRequest = WebRequest.Create(url)
             Richiesta.Method = method
-            Dim temp As String = data
-            Dim byteArray() As Byte = Encoding.UTF8.GetBytes(temp)
+            Dim byteArray() As Byte = Encoding.UTF8.GetBytes(data)
             Richiesta.ContentType = "application/x-www-form-urlencoded"
             ' ContentLength is the UTF-8 byte count, not the character count. For example, "à" is
             ' 1 character but 2 bytes.
@@ -474,7 +473,6 @@ Partial Public Class ImpostaDatiAGCOM
             dataresp.Close()
             Return Risposta
         Catch ex As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
     End Function

@@ -95,8 +95,7 @@ Public Class Login
             req.Method = method
 
             ' Impostazione dei dati da inviare mediante POST  
-            Dim dataToSend As String = data
-            Dim postData() As Byte = System.Text.Encoding.UTF8.GetBytes(dataToSend)
+            Dim postData() As Byte = System.Text.Encoding.UTF8.GetBytes(data)
             req.ContentType = "application/x-www-form-urlencoded"
             req.ContentLength = postData.Length
 
@@ -115,7 +114,6 @@ Public Class Login
             resp.Close()
             Return res
         Catch ex As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
     End Function

@@ -124,8 +124,7 @@ Public Partial Class ModificaPassword
             ' Set the Method property of the request to POST.
             request.Method = method
             ' Create POST data and convert it to a byte array.
-            Dim debug As String = data
-            Dim byteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(debug)
+            Dim byteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(data)
             ' Set the ContentType property of the WebRequest.
             request.ContentType = "application/x-www-form-urlencoded"
             ' Set the ContentLength property of the WebRequest.
@@ -151,7 +150,6 @@ Public Partial Class ModificaPassword
 
             Return responseFromServer
         Catch ex As Exception
-            Dim MyMsg As String = ErrorToString()
             Return "ERROR"
         End Try
     End Function

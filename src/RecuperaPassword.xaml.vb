@@ -88,9 +88,8 @@ Public Class RecuperaPassword
             Dim objStream As System.IO.Stream
             objRequest = System.Net.WebRequest.Create(url)
             objRequest.Method = method 'Eg POST, GET
-            Dim buffer As String = data
             Dim encoding As New System.Text.UTF8Encoding()
-            Dim postData As Byte() = encoding.GetBytes(buffer)
+            Dim postData As Byte() = encoding.GetBytes(data)
             objRequest.ContentType = "application/x-www-form-urlencoded"
             ' The length is the UTF-8 byte count, not the character count: "è" counts as 2.
             objRequest.ContentLength = postData.Length
@@ -107,7 +106,6 @@ Public Class RecuperaPassword
             objResponse.Close()
             Return pageContent
         Catch ex As Exception
-            Dim myMsg As String = ErrorToString()
             Return "ERROR"
         End Try
     End Function

@@ -126,9 +126,8 @@ Public Class RecuperoPinRegistrazione
             request.Method = method
 
 
-            Dim strData As String = data
             Dim encoding As Encoding = Encoding.UTF8
-            Dim byteData() As Byte = encoding.GetBytes(strData)
+            Dim byteData() As Byte = encoding.GetBytes(data)
 
             request.ContentType = "application/x-www-form-urlencoded"
             ' This is the UTF-8 byte count, not the string length. It must be set before
@@ -153,7 +152,6 @@ Public Class RecuperoPinRegistrazione
             response.Close()
             Return webResponseString
         Catch ex As Exception
-            ErrorToString()
             ' Any exception becomes this marker. It has no separator, so the caller treats it as a
             ' connection error.
             Return "ERROR"

@@ -93,7 +93,6 @@ Public Class Registrazione
             Return responseFromServer
 
         Catch ex As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
     End Function

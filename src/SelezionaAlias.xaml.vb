@@ -304,8 +304,7 @@ Public Class SelezionaAlias
         Try
             Dim request As WebRequest = WebRequest.Create(url)
             request.Method = method
-            Dim postData As String = data
-            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(postData)
+            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(data)
             request.ContentType = "application/x-www-form-urlencoded"
             request.ContentLength = byteArray.Length
             Dim dataStream As Stream = request.GetRequestStream()
@@ -320,7 +319,6 @@ Public Class SelezionaAlias
             response.Close()
             Return responseFromServer
         Catch ex As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
     End Function

@@ -14,8 +14,7 @@ Public Class VisuaCostoSms
         Try
             Dim objRequest As System.Net.WebRequest = System.Net.WebRequest.Create(url)
             objRequest.Method = method
-            Dim strNewValue As String = data
-            Dim byteData() As Byte = System.Text.Encoding.UTF8.GetBytes(strNewValue)
+            Dim byteData() As Byte = System.Text.Encoding.UTF8.GetBytes(data)
 
             objRequest.ContentType = "application/x-www-form-urlencoded"
             objRequest.ContentLength = byteData.Length
@@ -37,7 +36,6 @@ Public Class VisuaCostoSms
             PHP = strResult
         Catch ex As Exception
             ' Error - return an error message instead
-            ErrorToString()
             PHP = "ERROR"
         End Try
     End Function

@@ -88,8 +88,7 @@ Partial Public Class VisuaDelayedSms
             'Send the POST
             Dim webRequest As WebRequest = WebRequest.Create(url)
             webRequest.Method = method
-            Dim postData As String = data
-            Dim byteArray() As Byte = Encoding.UTF8.GetBytes(postData)
+            Dim byteArray() As Byte = Encoding.UTF8.GetBytes(data)
             webRequest.ContentType = "application/x-www-form-urlencoded"
             webRequest.ContentLength = byteArray.Length
             Dim dataStream As Stream = webRequest.GetRequestStream()
@@ -106,7 +105,6 @@ Partial Public Class VisuaDelayedSms
             Return Risultato
 
         Catch ex As Exception
-            Dim err As String = ErrorToString()
             Return "ERROR" 'Failed to communicate 
 
         End Try
@@ -155,8 +153,6 @@ Partial Public Class VisuaDelayedSms
     End Sub
 
     Private Sub cancellaSmsBackground_DoWork(sender As Object, e As DoWorkEventArgs) Handles cancellaSmsBackground.DoWork
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
-
         Dim myStrInvio As String = ""
         Dim S As String
         Dim num As Integer = 0

@@ -233,8 +233,6 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
    End Sub
 #Region "BACKGROUND DELIVERY REPORT CANCELLAZIONE SMS"
    Private Sub cancellaSmsBackground_DoWork(sender As System.Object, e As System.ComponentModel.DoWorkEventArgs) Handles cancellaSmsBackground.DoWork
-      Dim worker As BackgroundWorker
-      worker = DirectCast(sender, BackgroundWorker)
       Dim listaId As String = ""
       Dim Id As Integer = 0
       Dim idd As String = ""
@@ -313,13 +311,10 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
    End Function
 
    Public Function PHP(ByVal url As String, ByVal method As String, ByVal data As String)
-      ' 1 - Delcare request/response/responsestream object:
-      ' 2 - Make a reqquest stream to get the string request
       Try
          Dim request As WebRequest = WebRequest.Create(url)
          request.Method = method
-         Dim postData As String = data
-         Dim byteArray As Byte() = UTF8Encoding.UTF8.GetBytes(postData)
+         Dim byteArray As Byte() = UTF8Encoding.UTF8.GetBytes(data)
          request.ContentType = "application/x-www-form-urlencoded"
          request.ContentLength = byteArray.Length
          Dim dataStream As Stream = request.GetRequestStream()
@@ -335,7 +330,6 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          response.Close()
          Return responseFromServer
       Catch ex As Exception
-         Dim errorString As String = ErrorToString()
          Return "ERROR"
       End Try
    End Function

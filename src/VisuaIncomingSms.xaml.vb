@@ -115,11 +115,7 @@ Public Class VisuaIncomingSms
                System.Net.WebRequest.Create(url)
             myrequest.Method = method
 
-            Dim postData As String
-
-            postData = data
-
-            Dim byteData As Byte() = System.Text.Encoding.UTF8.GetBytes(postData)
+            Dim byteData As Byte() = System.Text.Encoding.UTF8.GetBytes(data)
 
             myrequest.ContentType = "application/x-www-form-urlencoded"
             myrequest.ContentLength = byteData.Length
@@ -145,7 +141,6 @@ Public Class VisuaIncomingSms
 
             Return retorno
         Catch ex As Exception
-            Dim errorText = ErrorToString()
             Return "ERROR"
 
         End Try
@@ -206,9 +201,6 @@ Public Class VisuaIncomingSms
     End Sub
 
     Private Sub cancellaSmsBackground_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles cancellaSmsBackground.DoWork
-        Dim senderLocal As BackgroundWorker = CType(sender, BackgroundWorker)
-
-
         Dim Messaggio As String = ""
         Dim myIdSms As String
         Dim myIndex As Integer = 0

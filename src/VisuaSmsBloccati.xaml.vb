@@ -111,8 +111,6 @@ Public Class VisuaSmsBloccati
     End Sub
 
     Private Sub backgroundWorker1_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles backgroundWorker1.DoWork
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
-
         Dim data As String = ""
         Dim IdSmsStr As String
         Dim ContaSms As Integer = 0
@@ -303,8 +301,7 @@ Public Class VisuaSmsBloccati
         Try
             Dim request As WebRequest = WebRequest.Create(url)
             request.Method = method ' Post method
-            Dim postData As String = data
-            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(postData) ' Encode post data
+            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(data) ' Encode post data
             request.ContentType = "application/x-www-form-urlencoded" ' Set content type
             request.ContentLength = byteArray.Length ' Set length
             Dim dataStream As Stream = request.GetRequestStream()
@@ -321,7 +318,6 @@ Public Class VisuaSmsBloccati
             response.Close()
             Return responseFromServer
         Catch ex As Exception
-            Dim a As String = ErrorToString()
             Return "ERROR"
         End Try
     End Function
@@ -380,8 +376,6 @@ Public Class VisuaSmsBloccati
     End Sub
 
     Private Sub cancellaSmsBackground_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles cancellaSmsBackground.DoWork
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
-
         Dim data As String = ""
         Dim IdSmsStr As String
         Dim ContaSms As Integer = 0

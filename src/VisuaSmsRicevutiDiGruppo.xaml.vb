@@ -193,13 +193,11 @@ Public Class VisuaSmsRicevutiDiGruppo
         Try
             Dim req As WebRequest
             Dim resp As WebResponse
-            Dim post As String
             Dim stream As IO.Stream
 
             req = WebRequest.Create(url)
             req.Method = method
-            post = data
-            Dim bs As Byte() = System.Text.Encoding.UTF8.GetBytes(post)
+            Dim bs As Byte() = System.Text.Encoding.UTF8.GetBytes(data)
 
             req.ContentType = "application/x-www-form-urlencoded"
             req.ContentLength = bs.Length
@@ -217,7 +215,6 @@ Public Class VisuaSmsRicevutiDiGruppo
             resp.Close()
             Return returndata
         Catch
-            ErrorToString()
             Return "ERROR"
         End Try
 
@@ -268,7 +265,6 @@ Public Class VisuaSmsRicevutiDiGruppo
     End Sub
 
     Private Sub cancellaSmsBackground_DoWork(ByVal sender As Object, ByVal e As DoWorkEventArgs) Handles cancellaSmsBackground.DoWork
-        Dim worker As BackgroundWorker = CType(sender, BackgroundWorker)
         Dim datiDaInviareASpeed As String = ""
         Dim value As String = ""
         Dim contatore As Integer = 0

@@ -250,8 +250,7 @@ Partial Public Class modificaContatti
         Try
             Dim req As System.Net.WebRequest = System.Net.WebRequest.Create(url)
             req.Method = method ' Post method
-            Dim reqstr As String = data ' Data to post
-            Dim req_array() As Byte = System.Text.Encoding.UTF8.GetBytes(reqstr) ' turn our request string into a byte stream
+            Dim req_array() As Byte = System.Text.Encoding.UTF8.GetBytes(data) ' turn our request string into a byte stream
             req.ContentType = "application/x-www-form-urlencoded" ' this is important. If you are posting webform 
             ' using a normal Http Request then the 
             ' content type is x-www-form-urlencoded.
@@ -271,7 +270,6 @@ Partial Public Class modificaContatti
             Return recvstr
 
         Catch e As Exception
-            ErrorToString()
             Return "ERROR"
         End Try
 

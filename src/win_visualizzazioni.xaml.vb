@@ -27,10 +27,9 @@ Partial Public Class WinVisualizzazioni
         Try
             Dim request As WebRequest = WebRequest.Create(url)
             request.Method = method
-            Dim postDatas As String = data
             ' Callers escape the values with CodificaParametro, so the body they build is plain
             ' ASCII.
-            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(postDatas)
+            Dim byteArray As Byte() = Encoding.UTF8.GetBytes(data)
             request.ContentType = "application/x-www-form-urlencoded"
             ' ContentLength must equal the number of bytes written, not the number of characters.
             ' In UTF-8 these differ as soon as a non-ASCII character appears: "pè" is two
@@ -54,7 +53,6 @@ Partial Public Class WinVisualizzazioni
             response.Close()
             Return responseFromServer
         Catch ex As Exception
-            Dim errMsg = ErrorToString()
             Return "ERROR"
         End Try
     End Function
