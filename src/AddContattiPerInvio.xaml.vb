@@ -49,7 +49,6 @@ Partial Public Class AddContattiPerInvio
                 Exit Sub
             End Try
             If myLettoreFile.DialogResult = True Then
-                Dim j = myLettoreFile.arrPhoneAddress.Count
                 For i As Integer = 0 To myLettoreFile.arrPhoneAddress.Count - 1
                     Dim str = myLettoreFile.arrPhoneAddress(i)
                     Dim ContattoSingolo As New ContattiDiGruppo

@@ -117,8 +117,7 @@ Public Class GestioneContattiImportati
             'POPOLO LA LISTA DEI CONTATTI DA AGGIUNGERE
             For x As Integer = 0 To ListView1.SelectedItems.Count - 1
                 Dim Rubric As New ContattiDiGruppo
-                Dim rubrica As New DatiAddress
-                rubrica = ListView1.SelectedItems(x)
+                Dim rubrica As DatiAddress = ListView1.SelectedItems(x)
 
                 Rubric.PhoneNumber = rubrica.Address
                 Rubric.PhoneNumber = Trim(Rubric.PhoneNumber)

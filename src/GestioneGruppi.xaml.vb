@@ -118,8 +118,7 @@ Partial Public Class GestioneGruppi
         For i As Integer = 0 To nGruppi - 2
             For j As Integer = i + 1 To nGruppi - 1
                 If rubrica(i).NomeGruppo.ToLower > rubrica(j).NomeGruppo.ToLower Then
-                    Dim tmp As New DatiGruppi
-                    tmp = rubrica(i)
+                    Dim tmp As DatiGruppi = rubrica(i)
                     rubrica(i) = rubrica(j)
                     rubrica(j) = tmp
                 End If

@@ -260,8 +260,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
 
@@ -275,8 +273,6 @@ Public Class ImportContattiDaRubrica
 
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         ' This takes the group's list by reference, so the caller receives the same List instance
         ' held in the address book.
@@ -302,8 +298,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -311,8 +305,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -329,8 +321,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -338,8 +328,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -357,8 +345,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -366,8 +352,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -385,8 +369,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -394,8 +376,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -412,8 +392,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -421,8 +399,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -440,8 +416,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -449,8 +423,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -469,8 +441,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -478,8 +448,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -498,8 +466,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -507,8 +473,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 
@@ -527,8 +491,6 @@ Public Class ImportContattiDaRubrica
         'considerare la pagina in cui siamo
         Dim myChiave = (PaginaCorrente - 1) * 10 + KeyGruppo
 
-        Dim myNuovoNomeGruppo = datiRubricaMenoGruppoScelto(myChiave).NomeGruppo
-
 
         'se nel gruppo non ci sono contatti, visualizza msg
         If datiRubricaMenoGruppoScelto(myChiave).ElencoContatti.Count = 0 Then
@@ -536,8 +498,6 @@ Public Class ImportContattiDaRubrica
             Me.DialogResult = False
             Exit Sub
         End If
-
-        myContatti = New List(Of ContattiDiGruppo)
 
         myContatti = datiRubricaMenoGruppoScelto(myChiave).ElencoContatti
 

@@ -84,12 +84,10 @@ Public Class InvioDelayedSms
         ' choice.
         If DateTimePicker1.IsEnabled = True Then
             'in DatadiOraInvio è memorizzata la data e l'ora che mi è stata data dal form
-            Dim DatadiOraInvio = New Date
-            DatadiOraInvio = DateTimePicker1.SelectedDate
+            Dim DatadiOraInvio As Date = DateTimePicker1.SelectedDate
 
-            Dim DatadaInviare = New Date
             ' Local time is converted to UTC, e.g. 10:30 at UTC+1 becomes 9:30.
-            DatadaInviare = DatadiOraInvio.ToUniversalTime
+            Dim DatadaInviare As Date = DatadiOraInvio.ToUniversalTime
 
             ' Fields are unpadded and seconds are dropped: 7 March at 9:05 UTC gives
             ' "year,3,7,9,5".
@@ -137,11 +135,9 @@ Public Class InvioDelayedSms
         If DateTimePicker1.IsEnabled = True Then
 
             'in DatadiOraInvio è memorizzata la data e l'ora che mi è stata data dal form
-            Dim DatadiOraInvio = New Date
-            DatadiOraInvio = DateTimePicker1.SelectedDate
+            Dim DatadiOraInvio As Date = DateTimePicker1.SelectedDate
 
-            Dim DatadaInviare = New Date
-            DatadaInviare = DatadiOraInvio.ToUniversalTime
+            Dim DatadaInviare As Date = DatadiOraInvio.ToUniversalTime
 
             OrarioDiInvio = DatadaInviare.Year.ToString & "," & DatadaInviare.Month.ToString & "," & DatadaInviare.Day.ToString & ","
             OrarioDiInvio &= DatadaInviare.Hour.ToString & "," & DatadaInviare.Minute.ToString
@@ -188,11 +184,9 @@ Public Class InvioDelayedSms
         If DateTimePicker1.IsEnabled = True Then
 
             'in DatadiOraInvio è memorizzata la data e l'ora che mi è stata data dal form
-            Dim DatadiOraInvio = New Date
-            DatadiOraInvio = DateTimePicker1.SelectedDate
+            Dim DatadiOraInvio As Date = DateTimePicker1.SelectedDate
 
-            Dim DatadaInviare = New Date
-            DatadaInviare = DatadiOraInvio.ToUniversalTime
+            Dim DatadaInviare As Date = DatadiOraInvio.ToUniversalTime
 
             OrarioDiInvio = DatadaInviare.Year.ToString & "," & DatadaInviare.Month.ToString & "," & DatadaInviare.Day.ToString & ","
             OrarioDiInvio &= DatadaInviare.Hour.ToString & "," & DatadaInviare.Minute.ToString

@@ -10,7 +10,6 @@ Public Class Msg1OpzioneMultiRiga
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Dim flowDocument As New FlowDocument()
         Dim r As New Run(My.Settings.Messaggio1Riga)
-        Dim t As New Bold(New Run("edit me!"))
         Dim p As New Paragraph()
         p.Inlines.Add(r)
         flowDocument.Blocks.Add(p)

@@ -69,7 +69,6 @@ Public Class RecuperaPassword
     Private Sub Window_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles MyBase.Loaded
         Dim flowDocument As New FlowDocument()
         Dim r As New Run("Immetti l'indirizzo email con cui ti sei registrato. Lì riceverai i dati del tuo account")
-        Dim t As New Bold(New Run("edit me!"))
         Dim p As New Paragraph()
         p.Inlines.Add(r)
         flowDocument.Blocks.Add(p)

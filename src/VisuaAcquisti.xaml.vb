@@ -11,8 +11,7 @@ Public Class VisuaAcquisti
         Dim i As Integer
         myVisuaDati.Clear()
         For i = 0 To Costanti.arrDatiAcquisti.Count - 1
-            Dim dati As New DatiAcquisti
-            dati = Costanti.arrDatiAcquisti(i)
+            Dim dati As DatiAcquisti = Costanti.arrDatiAcquisti(i)
             myVisuaDati.Add(New DatiTabellaAcquisti() With {.NumeroSmsAcquistati = dati.EuroDiRicarica, .TimeAcquisto = dati.TimeAcquisto})
         Next
         view2.Source = myVisuaDati

@@ -30,8 +30,7 @@ Partial Public Class VisuaDelayedSms
         myVisuaDati.Clear()
 
         For i As Integer = 0 To arrSmsInviatiDaTutti.Count - 1
-            Dim myDatiPresiDallArr As New DatiSms
-            myDatiPresiDallArr = arrSmsInviatiDaTutti.ElementAt(i)
+            Dim myDatiPresiDallArr As DatiSms = arrSmsInviatiDaTutti.ElementAt(i)
 
             Dim aString() As Byte = Nothing
             Dim aByte As Byte
@@ -231,9 +230,7 @@ Partial Public Class VisuaDelayedSms
 
 
                         For i As Integer = 0 To arrSmsInviatiDaTutti.Count - 1
-                            Dim myDatiPresiDallArr As New DatiSms
-
-                            myDatiPresiDallArr = arrSmsInviatiDaTutti.ElementAt(i)
+                            Dim myDatiPresiDallArr As DatiSms = arrSmsInviatiDaTutti.ElementAt(i)
                             If myDatiPresiDallArr.recipient = "" Then
                                 myDatiPresiDallArr.recipient = "Non Valido"
                             End If
@@ -352,8 +349,7 @@ Partial Public Class VisuaDelayedSms
                         myVisuaDati.Clear()
 
                         For i As Integer = 0 To arrSmsInviatiDaTutti.Count - 1
-                            Dim myDatiPresiDallArr As New DatiSms
-                            myDatiPresiDallArr = arrSmsInviatiDaTutti.ElementAt(i)
+                            Dim myDatiPresiDallArr As DatiSms = arrSmsInviatiDaTutti.ElementAt(i)
                             myVisuaDati.Add(New DatiTabellaSms() With {.SenderId = myDatiPresiDallArr.SenderId, .SmsText = myDatiPresiDallArr.SmsText, .recipient = myDatiPresiDallArr.recipient, .DataInvio = myDatiPresiDallArr.DataInvio})
 
                         Next

@@ -169,8 +169,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
       ' carica la collection che rappresente gli elementi visualizzati nella collection
       myVisuaDati.Clear()
       For Ciclo As Integer = 0 To Me.listDeliveryReport.Count - 1
-         Dim unElem As New DatiDeliveryReport
-         unElem = Me.listDeliveryReport.ElementAt(Ciclo)
+         Dim unElem As DatiDeliveryReport = Me.listDeliveryReport.ElementAt(Ciclo)
          myVisuaDati.Add(New DatiTabellaDeliveryReport With {.PhoneDestinatario = unElem.PhoneDestinatario, .TestoSms = unElem.TestoSms, .RisultatoInvio = unElem.RisultatoInvio, .TipoDiErrore = unElem.TipoDiErrore, .DataInvio = unElem.DataInvio, .IdSms = unElem.IdSms, .DataConsegnaReport = unElem.DataConsegnaReport})
       Next
       view2.Source = myVisuaDati
@@ -381,8 +380,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
                mssg.ShowDialog()
             Else
                For Ciclo As Integer = 0 To listaDati.Count - 1
-                  Dim unElem As New DatiDeliveryReport
-                  unElem = listaDati.ElementAt(Ciclo)
+                  Dim unElem As DatiDeliveryReport = listaDati.ElementAt(Ciclo)
                   myVisuaDati.Add(New DatiTabellaDeliveryReport With {.PhoneDestinatario = unElem.PhoneDestinatario, .TestoSms = unElem.TestoSms, .RisultatoInvio = unElem.RisultatoInvio, .TipoDiErrore = unElem.TipoDiErrore, .DataInvio = unElem.DataInvio, .IdSms = unElem.IdSms, .DataConsegnaReport = unElem.DataConsegnaReport})
                Next
                view2.Source = myVisuaDati

@@ -22,8 +22,7 @@ Public Class VisuaIncomingSms
         CaricaIncomingSms()
 
         For I As Integer = 0 To arrDatiIncomingSms.Count - 1
-            Dim myDatiDaAggiungere As New DatiIncomingSms
-            myDatiDaAggiungere = arrDatiIncomingSms.ElementAt(I)
+            Dim myDatiDaAggiungere As DatiIncomingSms = arrDatiIncomingSms.ElementAt(I)
             myDatiDaAggiungere.TextSms = Strings.Left(myDatiDaAggiungere.TextSms, 1000)
             myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbCrLf, " ")
             myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbLf, " ")
@@ -270,8 +269,7 @@ Public Class VisuaIncomingSms
                     CaricaIncomingSms()
                     myVisuaDati.Clear()
                     For I As Integer = 0 To arrDatiIncomingSms.Count - 1
-                        Dim myDatiDaAggiungere As New DatiIncomingSms
-                        myDatiDaAggiungere = arrDatiIncomingSms.ElementAt(I)
+                        Dim myDatiDaAggiungere As DatiIncomingSms = arrDatiIncomingSms.ElementAt(I)
                         myDatiDaAggiungere.TextSms = Strings.Left(myDatiDaAggiungere.TextSms, 1000)
                         myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbCrLf, " ")
                         myDatiDaAggiungere.TextSms = myDatiDaAggiungere.TextSms.Replace(vbLf, " ")

@@ -28,8 +28,7 @@ Public Class VisuaSmsBloccati
 
         myVisuaDati.Clear()
         For k = 0 To Costanti.arrDatiSmsBlocked.Count - 1
-            Dim DatiSmsBlockedTemp As New DatiSmsBlocked
-            DatiSmsBlockedTemp = Costanti.arrDatiSmsBlocked.ElementAt(k)
+            Dim DatiSmsBlockedTemp As DatiSmsBlocked = Costanti.arrDatiSmsBlocked.ElementAt(k)
             If DatiSmsBlockedTemp.Address = "" Then
                 DatiSmsBlockedTemp.Address = "Non Valido"
             End If
@@ -187,8 +186,7 @@ Public Class VisuaSmsBloccati
                         CaricaSmsBloccati()
                         myVisuaDati.Clear()
                         For k = 0 To Costanti.arrDatiSmsBlocked.Count - 1
-                            Dim DatiSmsBlockedTemp As New DatiSmsBlocked
-                            DatiSmsBlockedTemp = Costanti.arrDatiSmsBlocked.ElementAt(k)
+                            Dim DatiSmsBlockedTemp As DatiSmsBlocked = Costanti.arrDatiSmsBlocked.ElementAt(k)
                             If DatiSmsBlockedTemp.Address = "" Then
                                 DatiSmsBlockedTemp.Address = "Non Valido"
                             End If
@@ -450,8 +448,7 @@ Public Class VisuaSmsBloccati
                         CaricaSmsBloccati()
                         myVisuaDati.Clear()
                         For k = 0 To Costanti.arrDatiSmsBlocked.Count - 1
-                            Dim DatiSmsBlockedTemp As New DatiSmsBlocked
-                            DatiSmsBlockedTemp = Costanti.arrDatiSmsBlocked.ElementAt(k)
+                            Dim DatiSmsBlockedTemp As DatiSmsBlocked = Costanti.arrDatiSmsBlocked.ElementAt(k)
                             If DatiSmsBlockedTemp.Address = "" Then
                                 DatiSmsBlockedTemp.Address = "Non Valido"
                             End If

@@ -97,8 +97,7 @@ Public Class VisuaSmsRicevutiDiGruppo
         Dim abyte As Byte
         Try
             For i = 0 To arrDatiIncomingSmsScelti.Count - 1
-                Dim rowDatiIncomingSms As New DatiIncomingSms
-                rowDatiIncomingSms = arrDatiIncomingSmsScelti.ElementAt(i)
+                Dim rowDatiIncomingSms As DatiIncomingSms = arrDatiIncomingSmsScelti.ElementAt(i)
                 rowDatiIncomingSms.TextSms = Strings.Left(rowDatiIncomingSms.TextSms, 1000)
                 rowDatiIncomingSms.TextSms = rowDatiIncomingSms.TextSms.Replace(vbCrLf, " ")
                 rowDatiIncomingSms.TextSms = rowDatiIncomingSms.TextSms.Replace(vbLf, " ")
@@ -343,8 +342,7 @@ Public Class VisuaSmsRicevutiDiGruppo
                         Next
 
                         For i = 0 To arrDatiIncomingSmsScelti.Count - 1
-                            Dim rowDatiIncomingSms As New DatiIncomingSms
-                            rowDatiIncomingSms = arrDatiIncomingSmsScelti.ElementAt(i)
+                            Dim rowDatiIncomingSms As DatiIncomingSms = arrDatiIncomingSmsScelti.ElementAt(i)
                             rowDatiIncomingSms.TextSms = Strings.Left(rowDatiIncomingSms.TextSms, 1000)
                             rowDatiIncomingSms.TextSms = rowDatiIncomingSms.TextSms.Replace(vbCrLf, " ")
                             rowDatiIncomingSms.TextSms = rowDatiIncomingSms.TextSms.Replace(vbLf, " ")

@@ -171,7 +171,6 @@ Partial Public Class modificaContatti
         ' prepara la ListView
         'leggo il contenuto del gruppo
         Dim ElencoContattiDiGruppo As New List(Of ContattiDiGruppo)
-        Dim DatiUnicoGruppo As New DatiGruppi
         For a = 0 To Costanti.datiRubrica.Count - 1
             If Costanti.datiRubrica.Item(a).NomeGruppo = NomeGruppoDiLavoro Then
                 ElencoContattiDiGruppo = Costanti.datiRubrica.Item(a).ElencoContatti

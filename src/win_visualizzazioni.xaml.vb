@@ -172,7 +172,6 @@ Partial Public Class WinVisualizzazioni
                                 ' field ends parsing.
                                 datiAcquisti.EuroDiRicarica = arrDati(0)
                                 datiAcquisti.TimeAcquisto = arrDati(1)
-                                datiAcquisti.TimeAcquisto = datiAcquisti.TimeAcquisto
                                 Costanti.arrDatiAcquisti.Add(datiAcquisti)
                             End If
 
@@ -579,9 +578,8 @@ Partial Public Class WinVisualizzazioni
         ' Nothing, and Nothing And True is Nothing, which If treats as False. A chosen but empty
         ' group name also skips the view.
         If ComboGruppo.DialogResult And ComboGruppo.GruppoScelto <> "" Then
-            Dim GruppoScelta As String = ComboGruppo.GruppoScelto
             Dim Visucont As New VisuaSmsRicevutiDiGruppo
-            Visucont.GruppoScelto = GruppoScelta
+            Visucont.GruppoScelto = ComboGruppo.GruppoScelto
             Visucont.ShowDialog()
         End If
     End Sub
