@@ -59,7 +59,7 @@ Public Partial Class ModificaPassword
         Dim NuovaPassword As String = TextBoxNuovaPassword.Text
 
 
-        Dim results() As String = Split(CStr(CallToPhp("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/ControlPanelModificaPassword.php", "POST", "UserName=" & CodificaParametro(UserName) & "&VecchiaPassword=" & CodificaParametro(VecchiaPassword) & "&NuovaPassword=" & CodificaParametro(NuovaPassword))), Costanti.Separatore1)
+        Dim results() As String = Split(CallToPhp("https://smsgateway.example/TuaSimIta/ControlPanelConBorsellino/ControlPanelModificaPassword.php", "POST", "UserName=" & CodificaParametro(UserName) & "&VecchiaPassword=" & CodificaParametro(VecchiaPassword) & "&NuovaPassword=" & CodificaParametro(NuovaPassword)), Costanti.Separatore1)
         If results.Length < 3 Then
             Try
                 Dim win4 As New Msg1opzioni1Riga()

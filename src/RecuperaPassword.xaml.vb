@@ -11,7 +11,7 @@ Public Class RecuperaPassword
             ' At least three fields are expected: index 1 is the status and index 2 the server's
             ' message. A failed call returns "ERROR", which gives one field and so reaches the
             ' connection-error branch.
-            arrMsg = Split(CallToPhp("https://messaging.example/ControlPanelConBorsellino/ControlPanelRecuperaAccount.php", "POST", "IndirizzoEmail=" & CodificaParametro(str) & "&nomePiattaforma=" & CStr(Costanti.Piattaforma)), Costanti.Separatore1)
+            arrMsg = Split(CallToPhp("https://messaging.example/ControlPanelConBorsellino/ControlPanelRecuperaAccount.php", "POST", "IndirizzoEmail=" & CodificaParametro(str) & "&nomePiattaforma=" & Costanti.Piattaforma), Costanti.Separatore1)
             If arrMsg.Length < 3 Then
                 Try
                     Dim w As New Msg1opzioni1Riga

@@ -162,7 +162,7 @@ Public Class Registrazione
             numeroCellulare = TextBoxNumCell.Text
 
 
-            Dim risposta As String() = Split(CStr(CallToPhp("https://portal.example/ControlPanelRegisterNuovo.php", "POST", "UserName=" + userName + "&Password=" + password + "&Email=" + email + "&NumeroCellulare=" + numeroCellulare + "&nomePiattaforma=" + Costanti.Piattaforma)), Costanti.Separatore1)
+            Dim risposta As String() = Split(CallToPhp("https://portal.example/ControlPanelRegisterNuovo.php", "POST", "UserName=" + userName + "&Password=" + password + "&Email=" + email + "&NumeroCellulare=" + numeroCellulare + "&nomePiattaforma=" + Costanti.Piattaforma), Costanti.Separatore1)
 
             If risposta.Length < 2 Then
                 Try
@@ -184,7 +184,7 @@ Public Class Registrazione
                 email = risposta(5)
 
                 'Here I send the e-mail
-                Dim risposta2 As String() = Split(CStr(CallToPhp("https://portal.example/InvioEmail.php", "POST", "PinDiRegistrazione=" + pinDiRegistrazione + "&UserName=" + userName + "&Email=" + email + "&Password=" + password)), Costanti.Separatore1)
+                Dim risposta2 As String() = Split(CallToPhp("https://portal.example/InvioEmail.php", "POST", "PinDiRegistrazione=" + pinDiRegistrazione + "&UserName=" + userName + "&Email=" + email + "&Password=" + password), Costanti.Separatore1)
 
                 If risposta2.Length < 2 Then
                     Try

@@ -48,8 +48,8 @@ Public Class VisuaCostoSms
         Dim prezzo As String = ""
         Dim soglia As String = ""
 
-        data = CStr(PHP("https://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) _
-                       & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password)))
+        data = PHP("https://pricelist.example/TuaSimIta/ControlPanelConBorsellino/ListinoPrezzi.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) _
+                       & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         listino = Split(data, Costanti.Separatore1)
         If listino.Length < 2 Then
             Try

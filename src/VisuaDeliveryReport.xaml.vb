@@ -272,7 +272,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          EventClass.ChiudiWinDiAttesa()
          MessageBox.Show(e.Error.Message)
       Else
-         Dim Lista() As String = Split(CType(e.Result, String), Costanti.Separatore1)
+         Dim Lista() As String = Split(e.Result, Costanti.Separatore1)
          If Lista.Length < 2 Then
             Try
                EventClass.ChiudiWinDiAttesa()

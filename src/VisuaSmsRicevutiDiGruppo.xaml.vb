@@ -107,7 +107,7 @@ Public Class VisuaSmsRicevutiDiGruppo
                 For j As Integer = 0 To rowDatiIncomingSms.TextSms.Length - 1
                     ' A character above 255 means the text is already decoded: it is shown as it is.
                     If AscW(rowDatiIncomingSms.TextSms(j)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(rowDatiIncomingSms.TextSms) : Exit For
-                    abyte = CType(Convert.ToInt32(rowDatiIncomingSms.TextSms(j)), Byte)
+                    abyte = Convert.ToInt32(rowDatiIncomingSms.TextSms(j))
                     utf8_byte(j) = abyte
                 Next
                 Dim msg As String = Encoding.UTF8.GetString(utf8_byte)
@@ -352,7 +352,7 @@ Public Class VisuaSmsRicevutiDiGruppo
                             For j As Integer = 0 To rowDatiIncomingSms.TextSms.Length - 1
                                 ' A character above 255 means the text is already decoded: it is shown as it is.
                                 If AscW(rowDatiIncomingSms.TextSms(j)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(rowDatiIncomingSms.TextSms) : Exit For
-                                abyte = CType(Convert.ToInt32(rowDatiIncomingSms.TextSms(j)), Byte)
+                                abyte = Convert.ToInt32(rowDatiIncomingSms.TextSms(j))
                                 utf8_byte(j) = abyte
                             Next
                             Dim msg As String = Encoding.UTF8.GetString(utf8_byte)
