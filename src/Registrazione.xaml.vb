@@ -7,7 +7,7 @@ Imports System.Windows.Input
 Public Class Registrazione
 
 
-    Private Sub TextBoxNickName_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxUserName.TextChanged
+    Private Sub TextBoxUserName_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxUserName.TextChanged
 
         Dim textHolder As String
         textHolder = Me.TextBoxUserName.Text
