@@ -21,9 +21,9 @@ Public Class CertificazioneCell
         If mypin.Length <> 5 Then
             tuttoOk = False
         Else
-            Dim strarray As String = CallToPhp("https://sms-gateway.example/ControlPanelConBorsellino/CtrPanelCertificazionePin.php", "POST", "UserName=" & UserName & "&NumeroCellulare=" & NumeroCellulare & "&myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
+            Dim risposta As String = CallToPhp("https://sms-gateway.example/ControlPanelConBorsellino/CtrPanelCertificazionePin.php", "POST", "UserName=" & UserName & "&NumeroCellulare=" & NumeroCellulare & "&myPIN=" & mypin & "&Venditore=" & Costanti.Venditore & "&nomePiattaforma=" & Costanti.Piattaforma)
 
-            myArray = Split(strarray, Costanti.Separatore1)
+            myArray = Split(risposta, Costanti.Separatore1)
 
             If myArray.Length < 2 Then
                 Try

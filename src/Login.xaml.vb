@@ -175,23 +175,23 @@ Public Class Login
 
     Private Sub TextBoxNickName_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxNickName.TextChanged
         If TextBoxNickName.Text.Length Then
-            Dim bl As String
+            Dim editString As String
             Dim temp As String
-            bl = TextBoxNickName.Text
+            editString = TextBoxNickName.Text
             Dim pos As Integer = TextBoxNickName.SelectionStart
-            Dim newPos As Integer = 0
+            Dim numeroSvuotati As Integer = 0
             For i As Integer = 0 To TextBoxNickName.Text.Length - 1
                 temp = TextBoxNickName.Text.Substring(i, 1)
                 If Costanti.charactersAllowed _
                 .Contains(temp) = False Then
                     'String.Replace returns a *new* string
-                    bl = bl.Replace(temp, String.Empty)
-                    newPos += 1
+                    editString = editString.Replace(temp, String.Empty)
+                    numeroSvuotati += 1
                 End If
             Next
-            If newPos > pos Then newPos = pos
-            TextBoxNickName.Text = bl
-            TextBoxNickName.Select(pos - newPos, 0)
+            If numeroSvuotati > pos Then numeroSvuotati = pos
+            TextBoxNickName.Text = editString
+            TextBoxNickName.Select(pos - numeroSvuotati, 0)
         End If
     End Sub
 

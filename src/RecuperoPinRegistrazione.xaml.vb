@@ -165,13 +165,13 @@ Public Class RecuperoPinRegistrazione
     ''' </summary>
     Private Sub TextBoxNumCell_TextChanged(sender As Object, e As TextChangedEventArgs) Handles TextBoxNumCell.TextChanged
         Dim inputText As String = Me.TextBoxNumCell.Text
-        Dim wasPreviewCharNotAnAllowedChar As String
+        Dim currentCharacter As String
         Dim startPosition As Integer = Me.TextBoxNumCell.SelectionStart
         Dim toRemove As Integer = 0
         For i As Integer = 0 To (Me.TextBoxNumCell.Text.Length - 1)
-            wasPreviewCharNotAnAllowedChar = Me.TextBoxNumCell.Text.Substring(i, 1)
-            If Not IsNumeric(wasPreviewCharNotAnAllowedChar) Then
-                inputText = (inputText.Replace(wasPreviewCharNotAnAllowedChar, String.Empty))
+            currentCharacter = Me.TextBoxNumCell.Text.Substring(i, 1)
+            If Not IsNumeric(currentCharacter) Then
+                inputText = (inputText.Replace(currentCharacter, String.Empty))
                 toRemove = 1
             End If
         Next

@@ -11,14 +11,14 @@ Public Class Registrazione
 
         Dim textHolder As String
         textHolder = Me.TextBoxUserName.Text
-        Dim progressiveNumber As String
+        Dim currentCharacter As String
         Dim positionHolder As Integer = Me.TextBoxUserName.SelectionStart
         Dim removalCount As Integer = 0
 
         For counter As Integer = 0 To TextBoxUserName.Text.Length - 1
-            progressiveNumber = TextBoxUserName.Text.Substring(counter, 1)
-            If Not Costanti.charactersAllowed.Contains(progressiveNumber) Then
-                textHolder = textHolder.Replace(progressiveNumber, String.Empty)
+            currentCharacter = TextBoxUserName.Text.Substring(counter, 1)
+            If Not Costanti.charactersAllowed.Contains(currentCharacter) Then
+                textHolder = textHolder.Replace(currentCharacter, String.Empty)
                 removalCount += 1
             End If
         Next
@@ -37,14 +37,14 @@ Public Class Registrazione
 
         Dim textHolder As String
         textHolder = Me.TextBoxPassword.Text
-        Dim progressiveNumber As String
+        Dim currentCharacter As String
         Dim positionHolder As Integer = Me.TextBoxPassword.SelectionStart
         Dim removalCount As Integer = 0
 
         For counter As Integer = 0 To TextBoxPassword.Text.Length - 1
-            progressiveNumber = TextBoxPassword.Text.Substring(counter, 1)
-            If Not Costanti.charactersAllowed.Contains(progressiveNumber) Then
-                textHolder = textHolder.Replace(progressiveNumber, String.Empty)
+            currentCharacter = TextBoxPassword.Text.Substring(counter, 1)
+            If Not Costanti.charactersAllowed.Contains(currentCharacter) Then
+                textHolder = textHolder.Replace(currentCharacter, String.Empty)
                 removalCount += 1
             End If
         Next
@@ -105,9 +105,9 @@ Public Class Registrazione
         If (TextBoxUserName.Text = "") Then
 
             Try
-                Dim popThumb As New Msg1opzioni1Riga
+                Dim finestraMessaggio As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "UserName non immesso"
-                popThumb.ShowDialog()
+                finestraMessaggio.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
             End Try
@@ -115,9 +115,9 @@ Public Class Registrazione
         ElseIf (TextBoxPassword.Text = "") Then
 
             Try
-                Dim popThumb As New Msg1opzioni1Riga
+                Dim finestraMessaggio As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Immetti Password"
-                popThumb.ShowDialog()
+                finestraMessaggio.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
             End Try
@@ -125,26 +125,26 @@ Public Class Registrazione
 
         ElseIf TextBoxNumCell.Text.Length < 2 Then
             Try
-                Dim popThumb As New Msg1opzioni1Riga
+                Dim finestraMessaggio As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Controlla il numero di cellulare immesso"
-                popThumb.ShowDialog()
+                finestraMessaggio.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
             End Try
 
         ElseIf TextBoxEmail.Text = "" Or Not TextBoxEmail.Text.Contains("@") Or Not TextBoxEmail.Text.Contains(".") Then
             Try
-                Dim popThumb As New Msg1opzioni1Riga
+                Dim finestraMessaggio As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Controlla il valore della e-mail immessa"
-                popThumb.ShowDialog()
+                finestraMessaggio.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
             End Try
         ElseIf Not (TextBoxEmail.Text = email_Copy.Text) Then
             Try
-                Dim popThumb As New Msg1opzioni1Riga
+                Dim finestraMessaggio As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Il valore delle mail immesse non sono uguali"
-                popThumb.ShowDialog()
+                finestraMessaggio.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
             End Try
@@ -166,9 +166,9 @@ Public Class Registrazione
 
             If risposta.Length < 2 Then
                 Try
-                    Dim popThumb As New Msg1opzioni1Riga
+                    Dim finestraMessaggio As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Server Connection Error"
-                    popThumb.ShowDialog()
+                    finestraMessaggio.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
                 End Try
@@ -188,9 +188,9 @@ Public Class Registrazione
 
                 If risposta2.Length < 2 Then
                     Try
-                        Dim popThumb As New Msg1opzioni1Riga
+                        Dim finestraMessaggio As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "Server Connection Error"
-                        popThumb.ShowDialog()
+                        finestraMessaggio.ShowDialog()
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
                     End Try
@@ -199,11 +199,11 @@ Public Class Registrazione
 
 
                 Try
-                    Dim popThumb As New Msg1OpzioneMultiRiga
+                    Dim finestraMessaggio As New Msg1OpzioneMultiRiga
                     Dim msg1 = "I Dati immessi sono stati registrati nei nostri DataBase." + vbCr + "Una email è stata inviata al Tuo indirizzo email con le istruzioni per completare la registrazione ed attivare il Tuo account." + vbCr + vbCr
                     Dim msg2 = "Se non completi la registrazione, seguendo le istruzioni fornite nella email che ti è stata inviata, l'account con cui ti sei registrato non potrà essere usato"
                     My.Settings.Messaggio1Riga = msg1 + msg2
-                    popThumb.ShowDialog()
+                    finestraMessaggio.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
                     DialogResult = False
@@ -213,11 +213,11 @@ Public Class Registrazione
                 DialogResult = True
 
             ElseIf response.ToLower = "errore" Then
-                Dim Msg1Multi As New Msg1opzioni1Riga
-                Msg1Multi.Owner = Me
+                Dim msg1Riga As New Msg1opzioni1Riga
+                msg1Riga.Owner = Me
                 Try
                     My.Settings.Messaggio1Riga = risposta(2)
-                    Msg1Multi.ShowDialog()
+                    msg1Riga.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground, Nothing)
                 End Try
@@ -241,14 +241,14 @@ Public Class Registrazione
 
         Dim textHolder As String
         textHolder = Me.TextBoxNumCell.Text
-        Dim progressiveNumber As String
+        Dim currentCharacter As String
         Dim positionHolder As Integer = Me.TextBoxNumCell.SelectionStart
         Dim removalCount As Integer = 0
 
         For counter As Integer = 0 To TextBoxNumCell.Text.Length - 1
-            progressiveNumber = TextBoxNumCell.Text.Substring(counter, 1)
-            If Not IsNumeric(progressiveNumber) Then
-                textHolder = textHolder.Replace(progressiveNumber, String.Empty)
+            currentCharacter = TextBoxNumCell.Text.Substring(counter, 1)
+            If Not IsNumeric(currentCharacter) Then
+                textHolder = textHolder.Replace(currentCharacter, String.Empty)
                 removalCount += 1
             End If
         Next
@@ -304,14 +304,14 @@ Public Class Registrazione
 
         Dim textHolder As String
         textHolder = Me.email_Copy.Text
-        Dim progressiveNumber As String
+        Dim currentCharacter As String
         Dim positionHolder As Integer = Me.email_Copy.SelectionStart
         Dim removalCount As Integer = 0
 
         For counter As Integer = 0 To email_Copy.Text.Length - 1
-            progressiveNumber = email_Copy.Text.Substring(counter, 1)
-            If Not validCharacter.Contains(progressiveNumber) Then
-                textHolder = textHolder.Replace(progressiveNumber, String.Empty)
+            currentCharacter = email_Copy.Text.Substring(counter, 1)
+            If Not validCharacter.Contains(currentCharacter) Then
+                textHolder = textHolder.Replace(currentCharacter, String.Empty)
                 removalCount += 1
             End If
         Next
@@ -331,14 +331,14 @@ Public Class Registrazione
 
         Dim textHolder As String
         textHolder = Me.TextBoxEmail.Text
-        Dim progressiveNumber As String
+        Dim currentCharacter As String
         Dim positionHolder As Integer = Me.TextBoxEmail.SelectionStart
         Dim removalCount As Integer = 0
 
         For counter As Integer = 0 To TextBoxEmail.Text.Length - 1
-            progressiveNumber = TextBoxEmail.Text.Substring(counter, 1)
-            If Not validCharacter.Contains(progressiveNumber) Then
-                textHolder = textHolder.Replace(progressiveNumber, String.Empty)
+            currentCharacter = TextBoxEmail.Text.Substring(counter, 1)
+            If Not validCharacter.Contains(currentCharacter) Then
+                textHolder = textHolder.Replace(currentCharacter, String.Empty)
                 removalCount += 1
             End If
         Next

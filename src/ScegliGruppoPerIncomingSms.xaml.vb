@@ -32,9 +32,9 @@ Public Class ScegliGruppoPerIncomingSms
         ' This runs after the grid is filled, so the notice appears over an empty page. Its text
         ' goes through My.Settings.Messaggio1Riga and is set before ShowDialog.
         If datiRubrica.Count = 0 Then
-            Dim formContatto As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Non è stato ancora creato nessun Gruppo."
-            formContatto.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
         End If
     End Sub
 

@@ -358,10 +358,10 @@ Public Class SelezionaAlias
                 End Try
             Else
                 Try
-                    Dim Messaggio1Riga As New Msg2opzioni1Riga
+                    Dim Messaggio2opzioni As New Msg2opzioni1Riga
                     My.Settings.Messaggio1Riga = "Confermi l'Alias scelto: '" + scelta + "' ?"
-                    Messaggio1Riga.ShowDialog()
-                    If Not (Messaggio1Riga.DialogResult) Then Exit Sub
+                    Messaggio2opzioni.ShowDialog()
+                    If Not (Messaggio2opzioni.DialogResult) Then Exit Sub
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.MsgBoxSetForeground Or MsgBoxStyle.SystemModal)
                     Exit Sub

@@ -235,7 +235,7 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
       Dim listaId As String = ""
       Dim Id As Integer = 0
       Dim idd As String = ""
-      Dim GenerateHtmlPage As String = ""
+      Dim rispostaServer As String = ""
       For Ciclo As Integer = 0 To Me.ListaIdSmsDaInviare_PerBackGrownd.Count - 1
          idd = Me.ListaIdSmsDaInviare_PerBackGrownd(Ciclo)
          listaId &= "&IdSmsKey_" & Id.ToString & "=" & CodificaValore(idd)
@@ -243,16 +243,16 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          If Id >= Costanti.NumSmsPacchettoPOST Then
             ' legge dalla pagina Php le info
             listaId = "UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & Id.ToString & listaId
-            GenerateHtmlPage = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
+            rispostaServer = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
             listaId = ""
             Id = 0
             System.Threading.Thread.Sleep(300)
-            Dim Lista() As String = Split(GenerateHtmlPage, Costanti.Separatore1)
+            Dim Lista() As String = Split(rispostaServer, Costanti.Separatore1)
             If Lista.Length < 2 Then
-               e.Result = GenerateHtmlPage
+               e.Result = rispostaServer
                Exit Sub
             ElseIf Lista(1).ToLower <> "ok" Then
-               e.Result = GenerateHtmlPage
+               e.Result = rispostaServer
                Exit Sub
             End If
          End If
@@ -260,9 +260,9 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
       If Id > 0 Then
          ' legge dalla pagina Php le info
          listaId = "UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password) & "&NumIdSmsInviati_DorveNix=" & Id.ToString & listaId
-         GenerateHtmlPage = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
+         rispostaServer = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/CancellaDeliveryReport.php", "POST", listaId)
       End If
-      e.Result = GenerateHtmlPage
+      e.Result = rispostaServer
    End Sub
 
    Private Sub cancellaSmsBackground_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles cancellaSmsBackground.RunWorkerCompleted
@@ -335,10 +335,10 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
 
 #Region "CARICA DELIVERY REPORT"
    Sub CaricaDeliveryReport()
-      Dim GenerateHtmlPage As String = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password))
+      Dim rispostaServer As String = PHP("https://delivery-panel.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaValore(My.Settings.NickName) & "&Password_DorveNix=" & CodificaValore(My.Settings.Password))
       ' carica la collection con tutti i dati
       Dim listaDati As New List(Of DatiDeliveryReport)
-      Dim lista() As String = Split(GenerateHtmlPage, Costanti.Separatore1)
+      Dim lista() As String = Split(rispostaServer, Costanti.Separatore1)
 
       ' verifica che le info siano complete e nella sequenza voluta:  "ok < dati >"
       If lista.Length < 2 Then

@@ -59,26 +59,26 @@ Partial Public Class WinVisualizzazioni
 
     Private Sub IncomingSms_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaIncomingSms.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaIncomingSms.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         '___________________________________________PARTE CHE VISUALIZZA I DATI__________________________________________________________________
         arrDatiIncomingSms.Clear()
         ' Reply layout: pieces are split on Chr(20). Piece 0 is not read, piece 1 is the status,
         ' and pieces from 2 on are records whose fields are split on Chr(19). For example "x" &
         ' Chr(20) & "ok" & Chr(20) & "r1" gives three pieces and one record.
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
 
         ' Fewer than two pieces means there is no status field. This covers an empty body and the
         ' "ERROR" returned by PHP.
         If dati_restituiti.Length < 2 Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -111,9 +111,9 @@ Partial Public Class WinVisualizzazioni
                 End Try
                 Try
                     If arrDatiIncomingSms.Count = 0 Then
-                        Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "No text message to be displayed"
-                        Msg1OpzioneInternet1Riga.ShowDialog()
+                        FinestraMessaggio1Riga.ShowDialog()
                     Else
                         Dim VisuaIncomingSms_Win As New VisuaIncomingSms
                         VisuaIncomingSms_Win.ShowDialog()
@@ -125,9 +125,9 @@ Partial Public Class WinVisualizzazioni
                 Exit Sub
             Else                                'identificatolo stato di errore
                 Try
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Write error to server"
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
                 End Try
@@ -138,23 +138,23 @@ Partial Public Class WinVisualizzazioni
     End Sub
     Private Sub ShowPurchases_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ShowPurchases.Click
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaAcquisti.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaAcquisti.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         '___________________________________________PARTE CHE VISUALIZZA I DATI__________________________________________________________________
         Costanti.arrDatiAcquisti.Clear()
         ' The shared list was cleared before this check, so a repeated click never appends to
         ' older results and a failed fetch leaves it empty.
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -181,9 +181,9 @@ Partial Public Class WinVisualizzazioni
                 End Try
                 Try
                     If Costanti.arrDatiAcquisti.Count = 0 Then
-                        Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "No Purchases to be displayed"
-                        Msg1OpzioneInternet1Riga.ShowDialog()
+                        FinestraMessaggio1Riga.ShowDialog()
                     Else
                         Dim VisuaAcquistiWin As New VisuaAcquisti
                         VisuaAcquistiWin.ShowDialog()
@@ -195,9 +195,9 @@ Partial Public Class WinVisualizzazioni
                 Exit Sub
             Else                                'identificatolo stato di errore
                 Try
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Write error to server"
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
                 End Try
@@ -209,25 +209,25 @@ Partial Public Class WinVisualizzazioni
     End Sub
     Private Sub DelayedSms_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles DelayedSms.Click
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
-        VisualizzaDelayedSms(htmlcode)
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaDelayedSms.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        VisualizzaDelayedSms(rispostaServer)
     End Sub
-    Private Sub VisualizzaDelayedSms(ByVal htmlcode As String)
+    Private Sub VisualizzaDelayedSms(ByVal rispostaServer As String)
         ' Cleared before parsing, even when the reply then turns out to be an error, so a failed
         ' fetch leaves the list empty.
         Costanti.arrSmsInviatiDaTutti.Clear()
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
         ' Same reply layout and length check as the other views.
         If dati_restituiti.Length < 2 Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -252,19 +252,19 @@ Partial Public Class WinVisualizzazioni
                                 If recipient = "" Then recipient = "Numero non corretto"
                                 DatiInviati.recipient = recipient                'numero utente
                                 DatiInviati.IdSms = arrDati(4)
-                                Dim ss As String = arrDati(3)
+                                Dim strDataInvio As String = arrDati(3)
                                 ' DateTime.Parse reads the text with the current culture. Text
                                 ' with no offset gives an Unspecified value, which ToLocalTime
                                 ' treats as UTC, so 10:00 becomes 11:00 on a UTC+1 machine. Text
                                 ' that carries an offset is already converted by Parse, and
                                 ' ToLocalTime leaves it as it is. Text that does not parse throws
                                 ' and, like a short record, ends the loop.
-                                Dim ll As DateTime = DateTime.Parse(ss)
-                                Dim GG As DateTime = ll.ToLocalTime
+                                Dim DataLetta As DateTime = DateTime.Parse(strDataInvio)
+                                Dim DataLocale As DateTime = DataLetta.ToLocalTime
                                 ' ToString with no format uses the current culture, so the shown
                                 ' date and time format follows the machine settings.
-                                ss = GG.ToString
-                                DatiInviati.DataInvio = ss
+                                strDataInvio = DataLocale.ToString
+                                DatiInviati.DataInvio = strDataInvio
                                 Costanti.arrSmsInviatiDaTutti.Add(DatiInviati)
                             End If
                         Next
@@ -273,9 +273,9 @@ Partial Public Class WinVisualizzazioni
                 End Try
                 Try
                     If Costanti.arrSmsInviatiDaTutti.Count = 0 Then
-                        Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "Non ci sono Sms posticipati da visualizzare"
-                        Msg1OpzioneInternet1Riga.ShowDialog()
+                        FinestraMessaggio1Riga.ShowDialog()
                     Else
                         Dim VisuaDelayedSms_win As New VisuaDelayedSms
                         VisuaDelayedSms_win.ShowDialog()
@@ -286,12 +286,12 @@ Partial Public Class WinVisualizzazioni
                 Exit Sub
             Else                                'identificatolo stato di errore
                 Try
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     ' For a status other than "ok", the server's own text from piece 2 is shown.
                     ' If that piece is missing, the index error is caught and its message goes to
                     ' MsgBox.
                     My.Settings.Messaggio1Riga = dati_restituiti(2)
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
                 End Try
@@ -306,21 +306,21 @@ Partial Public Class WinVisualizzazioni
 
     Private Sub SmsTuaSimNonInviati_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles SmsTuaSimNonInviati.Click
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaSmsBloccati.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisualizzaSmsBloccati.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         '___________________________________________PARTE CHE VISUALIZZA I DATI__________________________________________________________________
         Costanti.arrDatiSmsBlocked.Clear()
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -350,9 +350,9 @@ Partial Public Class WinVisualizzazioni
                 End Try
                 Try
                     If Costanti.arrDatiSmsBlocked.Count = 0 Then
-                        Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "Non presenti sms da inviare"
-                        Msg1OpzioneInternet1Riga.ShowDialog()
+                        FinestraMessaggio1Riga.ShowDialog()
                     Else
                         Dim VisuaSmsBloccati_Win As New VisuaSmsBloccati
                         VisuaSmsBloccati_Win.ShowDialog()
@@ -364,9 +364,9 @@ Partial Public Class WinVisualizzazioni
                 Exit Sub
             Else                                'identificatolo stato di errore
                 Try
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Write error to server"
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
                 End Try
@@ -379,9 +379,9 @@ Partial Public Class WinVisualizzazioni
 
     Private Sub ConnectedMobiles_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles ConnectedMobiles.Click
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
         ' Show is not modal, so the code goes straight on to the request. PHP runs on the UI
@@ -389,18 +389,18 @@ Partial Public Class WinVisualizzazioni
         Dim winAttesa As New MsgDiAttesa
         winAttesa.myMessage = "Data control in progress..."
         winAttesa.Show()
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaConnectedMobiles.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaConnectedMobiles.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         ' Called before any result dialog opens, also when PHP returned "ERROR".
         EventClass.ChiudiWinDiAttesa()   'chiude la divesa MsgDiAttesa
-        VisualizzaConnectedMobiles(htmlcode)
+        VisualizzaConnectedMobiles(rispostaServer)
     End Sub
-    Private Sub VisualizzaConnectedMobiles(ByVal htmlcode As String)
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+    Private Sub VisualizzaConnectedMobiles(ByVal rispostaServer As String)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
         If dati_restituiti.Length < 2 Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -415,24 +415,24 @@ Partial Public Class WinVisualizzazioni
         Dim Number As String = "0"
         If Esito.ToLower = "errore" Then            'identificatolo stato di errore
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = dati_restituiti(2)
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
             Exit Sub
         End If
         If Esito.ToLower = "app_mai_connessa" Then
-            Dim Msg1OpzioneInternet1RigaMULTI As New Msg1OpzioneMultiRiga
+            Dim FinestraMessaggioMultiRiga As New Msg1OpzioneMultiRiga
             ' With Owner set, the multi-line dialog stays above this window and is closed along
             ' with it.
-            Msg1OpzioneInternet1RigaMULTI.Owner = Me
+            FinestraMessaggioMultiRiga.Owner = Me
             Try
                 ' vbCr ends each line of the multi-line message.
                 My.Settings.Messaggio1Riga = "Ci sono stati problemi con la registrazione del tuo account." & vbCr
                 My.Settings.Messaggio1Riga = My.Settings.Messaggio1Riga & "L'unica soluzione è creare un nuovo account" & vbCr
-                Msg1OpzioneInternet1RigaMULTI.ShowDialog()
+                FinestraMessaggioMultiRiga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -440,9 +440,9 @@ Partial Public Class WinVisualizzazioni
         End If
         If Esito.ToLower <> "ok" Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Read error to server"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -460,13 +460,13 @@ Partial Public Class WinVisualizzazioni
                 ' This is a string comparison: only the exact text "0" counts as none, while "00"
                 ' or " 0" would be shown as a count.
                 If Number = "0" Then
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Nessun cellulare risulta connesso"
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 Else
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "I cellulari attualmente connessi sono " & Number
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 End If
 
             Catch ex As Exception
@@ -476,21 +476,21 @@ Partial Public Class WinVisualizzazioni
     End Sub
     Private Sub RapportoDiConsegna_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/VisuaDeliveryReport.php", "POST", "&UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
         '___________________________________________PARTE CHE VISUALIZZA I DATI__________________________________________________________________
         Dim listDeliveryReport As New List(Of DatiDeliveryReport)
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -522,9 +522,9 @@ Partial Public Class WinVisualizzazioni
                 End Try
                 Try
                     If listDeliveryReport.Count = 0 Then
-                        Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "No text message to be displayed"
-                        Msg1OpzioneInternet1Riga.ShowDialog()
+                        FinestraMessaggio1Riga.ShowDialog()
                     Else
                         Dim VisuaDeliveryReport_win As New VisuaDeliveryReport
                         VisuaDeliveryReport_win.listDeliveryReport = listDeliveryReport
@@ -542,9 +542,9 @@ Partial Public Class WinVisualizzazioni
                 Exit Sub
             Else                                'identificatolo stato di errore
                 Try
-                    Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Write error to server"
-                    Msg1OpzioneInternet1Riga.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
                 Catch ex As Exception
                     MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
                 End Try
@@ -556,9 +556,9 @@ Partial Public Class WinVisualizzazioni
 
     Private Sub SmsRicevuti_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles SmsRicevuti.Click
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
         Dim VisuaIncomingSms_Win As New VisuaIncomingSms
@@ -567,42 +567,42 @@ Partial Public Class WinVisualizzazioni
 
     Private Sub SmsRicevuti_PerGruppo_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles SmsRicevuti_PerGruppo.Click
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim ComboGruppo As New ScegliGruppoPerIncomingSms
-        ComboGruppo.ShowDialog()
+        Dim FinestraSceltaGruppo As New ScegliGruppoPerIncomingSms
+        FinestraSceltaGruppo.ShowDialog()
         ' DialogResult is a nullable Boolean. Closing the picker without setting it leaves
         ' Nothing, and Nothing And True is Nothing, which If treats as False. A chosen but empty
         ' group name also skips the view.
-        If ComboGruppo.DialogResult And ComboGruppo.GruppoScelto <> "" Then
-            Dim Visucont As New VisuaSmsRicevutiDiGruppo
-            Visucont.GruppoScelto = ComboGruppo.GruppoScelto
-            Visucont.ShowDialog()
+        If FinestraSceltaGruppo.DialogResult And FinestraSceltaGruppo.GruppoScelto <> "" Then
+            Dim VisuaSmsRicevutiDiGruppo_Win As New VisuaSmsRicevutiDiGruppo
+            VisuaSmsRicevutiDiGruppo_Win.GruppoScelto = FinestraSceltaGruppo.GruppoScelto
+            VisuaSmsRicevutiDiGruppo_Win.ShowDialog()
         End If
     End Sub
 
     Private Sub SmsInviatiNelMese_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles SmsInviatiNelMese.Click
 
         If ConnessioneInternet.IsInternetAvailable = False Then
-            Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+            Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
             My.Settings.Messaggio1Riga = "Internet connection not present"
-            Msg1OpzioneInternet1Riga.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
             Exit Sub
         End If
-        Dim htmlcode As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/SmsInviatiNelMese.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
-        VisualizzaSmsInviatiNelMese(htmlcode)
+        Dim rispostaServer As String = PHP("https://panel-service.example/TuaSimIta/ControlPanelConBorsellino/SmsInviatiNelMese.php", "POST", "UserName_DorveNix=" & CodificaParametro(My.Settings.NickName) & "&Password_DorveNix=" & CodificaParametro(My.Settings.Password))
+        VisualizzaSmsInviatiNelMese(rispostaServer)
     End Sub
-    Private Sub VisualizzaSmsInviatiNelMese(ByVal htmlcode As String)
-        Dim dati_restituiti As String() = Split(htmlcode, Costanti.Separatore1)
+    Private Sub VisualizzaSmsInviatiNelMese(ByVal rispostaServer As String)
+        Dim dati_restituiti As String() = Split(rispostaServer, Costanti.Separatore1)
 
         If dati_restituiti.Length < 2 Then          'controllo se il numero di dati restituiti è maggiore di 1
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -611,9 +611,9 @@ Partial Public Class WinVisualizzazioni
         Dim Esito As String = dati_restituiti(1)   'se è OK oppure ERRORE
         If Esito.ToLower = "errore" Then            'identificatolo stato di errore
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = dati_restituiti(2)
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
@@ -623,10 +623,10 @@ Partial Public Class WinVisualizzazioni
         ' Any status other than "ok" or "errore" returns without showing a message.
         If Esito.ToLower = "ok" Then       'visualizzo i dati
             Try
-                Dim Msg1OpzioneInternet1Riga As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 ' Piece 2 holds the count as text and is shown as it arrives.
                 My.Settings.Messaggio1Riga = "Sms inviati nel mese = " & dati_restituiti(2)
-                Msg1OpzioneInternet1Riga.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
             Catch ex As Exception
                 MsgBox(ex.Message, MsgBoxStyle.SystemModal Or MsgBoxStyle.MsgBoxSetForeground)
             End Try
