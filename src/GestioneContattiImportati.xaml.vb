@@ -116,17 +116,17 @@ Public Class GestioneContattiImportati
 
             'POPOLO LA LISTA DEI CONTATTI DA AGGIUNGERE
             For x As Integer = 0 To ListView1.SelectedItems.Count - 1
-                Dim Rubric As New ContattiDiGruppo
-                Dim rubrica As DatiAddress = ListView1.SelectedItems(x)
+                Dim ContattoDaAggiungere As New ContattiDiGruppo
+                Dim RigaSelezionata As DatiAddress = ListView1.SelectedItems(x)
 
-                Rubric.PhoneNumber = rubrica.Address
-                Rubric.PhoneNumber = Trim(Rubric.PhoneNumber)
-                Rubric.Nominativo = rubrica.Name
-                If Rubric.Nominativo = "" Then
-                    Rubric.Nominativo = "***"
+                ContattoDaAggiungere.PhoneNumber = RigaSelezionata.Address
+                ContattoDaAggiungere.PhoneNumber = Trim(ContattoDaAggiungere.PhoneNumber)
+                ContattoDaAggiungere.Nominativo = RigaSelezionata.Name
+                If ContattoDaAggiungere.Nominativo = "" Then
+                    ContattoDaAggiungere.Nominativo = "***"
                 End If
 
-                Me.ContattiDaAggiungereAlGruppo.Add(Rubric)
+                Me.ContattiDaAggiungereAlGruppo.Add(ContattoDaAggiungere)
             Next x
 
 

@@ -67,19 +67,19 @@ Partial Public Class GestioneGruppi
         For Each myElement As FrameworkElement In Elementi
             Dim SottoNome() As String = myElement.Name.Split("_")
             Dim Categoria As String = SottoNome(0)
-            Dim nome As Integer = Integer.Parse(SottoNome(1))
-            If nome < MostraFino Then
+            Dim KeyGruppo As Integer = Integer.Parse(SottoNome(1))
+            If KeyGruppo < MostraFino Then
                 If Categoria = "Border" Then
                     myElement.Visibility = Visibility.Visible
                     CaricaImmagineSuBorder(myElement, "gruppoBianco.png")
                 End If
                 If Categoria = "ContattiIngruppo" Then
                     myElement.Visibility = Visibility.Visible
-                    CType(myElement, Label).Content = datiRubrica(nome + ((Pagina - 1) * 10)).ElencoContatti.Count.ToString + " Contatti"
+                    CType(myElement, Label).Content = datiRubrica(KeyGruppo + ((Pagina - 1) * 10)).ElencoContatti.Count.ToString + " Contatti"
                 End If
                 If Categoria = "NomeGruppo" Then
                     myElement.Visibility = Visibility.Visible
-                    CType(myElement, Label).Content = datiRubrica(nome + ((Pagina - 1) * 10)).NomeGruppo
+                    CType(myElement, Label).Content = datiRubrica(KeyGruppo + ((Pagina - 1) * 10)).NomeGruppo
                 End If
             Else
                 myElement.Visibility = Visibility.Hidden
@@ -130,8 +130,8 @@ Partial Public Class GestioneGruppi
     Private Sub ModificaContatti_Clik(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim Nome_grid As String = sender.Parent.Name
         Dim parti() As String = Nome_grid.Split("_")
-        Dim nome As Integer = Integer.Parse(parti(1))
-        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + nome
+        Dim KeyGruppo As Integer = Integer.Parse(parti(1))
+        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + KeyGruppo
         Dim MyNomeGruppoDaModificare As String
         MyNomeGruppoDaModificare = datiRubrica(indice).NomeGruppo
         If datiRubrica(indice).ElencoContatti.Count = 0 Then
@@ -161,8 +161,8 @@ Partial Public Class GestioneGruppi
                     myElement = VisualTreeHelper.GetChild(GridDeiGruppi, child)
                     Dim SottoNome() As String = myElement.Name.Split("_")
                     Dim Categoria As String = SottoNome(0)
-                    Dim NomeContatto As Integer = Integer.Parse(SottoNome(1))
-                    If NomeContatto = nome AndAlso Categoria = "Border" Then
+                    Dim KeyGruppoPaginatore As Integer = Integer.Parse(SottoNome(1))
+                    If KeyGruppoPaginatore = KeyGruppo AndAlso Categoria = "Border" Then
                         myElement.Visibility = Visibility.Visible
                         CaricaImmagineSuBorder(myElement, "gruppoGrigio.png")
                         Exit Sub
@@ -178,8 +178,8 @@ Partial Public Class GestioneGruppi
     Private Sub AggiungiContatti_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim Nome_grid As String = sender.Parent.Name
         Dim parti() As String = Nome_grid.Split("_")
-        Dim nome As Integer = Integer.Parse(parti(1))
-        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + nome
+        Dim KeyGruppo As Integer = Integer.Parse(parti(1))
+        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + KeyGruppo
         Dim MyNomeGruppoDaModificare As String
         MyNomeGruppoDaModificare = datiRubrica(indice).NomeGruppo
 
@@ -200,8 +200,8 @@ Partial Public Class GestioneGruppi
             myElement = VisualTreeHelper.GetChild(GridDeiGruppi, child)
             Dim SottoNome() As String = myElement.Name.Split("_")
             Dim Categoria As String = SottoNome(0)
-            Dim NomeContatto As Integer = Integer.Parse(SottoNome(1))
-            If NomeContatto = nome AndAlso Categoria = "Border" Then
+            Dim KeyGruppoPaginatore As Integer = Integer.Parse(SottoNome(1))
+            If KeyGruppoPaginatore = KeyGruppo AndAlso Categoria = "Border" Then
                 myElement.Visibility = Visibility.Visible
                 CaricaImmagineSuBorder(myElement, "gruppoGrigio.png")
                 Exit Sub
@@ -211,8 +211,8 @@ Partial Public Class GestioneGruppi
     Private Sub RinominaGruppo_Clik(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim Nome_grid As String = sender.Parent.Name
         Dim parti() As String = Nome_grid.Split("_")
-        Dim nome As Integer = Integer.Parse(parti(1))
-        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + nome
+        Dim KeyGruppo As Integer = Integer.Parse(parti(1))
+        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + KeyGruppo
         Dim VecchioNomeGruppo As String
         VecchioNomeGruppo = datiRubrica(indice).NomeGruppo
 
@@ -269,8 +269,8 @@ Partial Public Class GestioneGruppi
                 myElement = VisualTreeHelper.GetChild(GridDeiGruppi, child)
                 Dim SottoNome() As String = myElement.Name.Split("_")
                 Dim Categoria As String = SottoNome(0)
-                Dim NomeContatto As Integer = Integer.Parse(SottoNome(1))
-                If NomeContatto = PosizioneProgrammata AndAlso Categoria = "Border" Then
+                Dim KeyGruppoPaginatore As Integer = Integer.Parse(SottoNome(1))
+                If KeyGruppoPaginatore = PosizioneProgrammata AndAlso Categoria = "Border" Then
                     myElement.Visibility = Visibility.Visible
                     CaricaImmagineSuBorder(myElement, "gruppoGrigio.png")
                     Exit Sub
@@ -284,8 +284,8 @@ Partial Public Class GestioneGruppi
     Private Sub CancellaGruppo_Clik(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         Dim Nome_grid As String = sender.Parent.Name
         Dim parti() As String = Nome_grid.Split("_")
-        Dim nome As Integer = Integer.Parse(parti(1))
-        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + nome
+        Dim KeyGruppo As Integer = Integer.Parse(parti(1))
+        Dim indice As Integer = ((PaginaCorrente - 1) * 10) + KeyGruppo
         Dim NomeGruppoCancellato As String
         NomeGruppoCancellato = datiRubrica(indice).NomeGruppo
         My.Settings.Messaggio1Riga = "Confermi cancellazione Gruppo '" + NomeGruppoCancellato + "' ?"
@@ -663,8 +663,8 @@ Partial Public Class GestioneGruppi
             myElement = VisualTreeHelper.GetChild(GridDeiGruppi, child)
             Dim SottoNome() As String = myElement.Name.Split("_")
             Dim Categoria As String = SottoNome(0)
-            Dim NomeContatto As Integer = Integer.Parse(SottoNome(1))
-            If NomeContatto = PosizioneProgrammata AndAlso Categoria = "Border" Then
+            Dim KeyGruppoPaginatore As Integer = Integer.Parse(SottoNome(1))
+            If KeyGruppoPaginatore = PosizioneProgrammata AndAlso Categoria = "Border" Then
                 myElement.Visibility = Visibility.Visible
                 CaricaImmagineSuBorder(myElement, "gruppoGrigio.png")
                 Exit Sub

@@ -32,21 +32,21 @@ Partial Public Class VisuaDelayedSms
         For i As Integer = 0 To arrSmsInviatiDaTutti.Count - 1
             Dim myDatiPresiDallArr As DatiSms = arrSmsInviatiDaTutti.ElementAt(i)
 
-            Dim aString() As Byte = Nothing
+            Dim utf8_byte() As Byte = Nothing
             Dim aByte As Byte
 
-            ReDim aString(myDatiPresiDallArr.SmsText.Length - 1)
+            ReDim utf8_byte(myDatiPresiDallArr.SmsText.Length - 1)
             For j As Integer = 0 To myDatiPresiDallArr.SmsText.Length - 1
                 ' A character above 255 means the text is already decoded: it is shown as it is.
-                If AscW(myDatiPresiDallArr.SmsText(j)) > 255 Then aString = System.Text.Encoding.UTF8.GetBytes(myDatiPresiDallArr.SmsText) : Exit For
+                If AscW(myDatiPresiDallArr.SmsText(j)) > 255 Then utf8_byte = System.Text.Encoding.UTF8.GetBytes(myDatiPresiDallArr.SmsText) : Exit For
                 aByte = Convert.ToInt32(myDatiPresiDallArr.SmsText(j))
 
-                aString(j) = aByte
+                utf8_byte(j) = aByte
             Next
 
             Dim myStringa As String
 
-            myStringa = System.Text.Encoding.UTF8.GetString(aString)
+            myStringa = System.Text.Encoding.UTF8.GetString(utf8_byte)
 
             myVisuaDati.Add(New DatiTabellaSms() With {.SenderId = myDatiPresiDallArr.SenderId, .SmsText = myStringa, .recipient = myDatiPresiDallArr.recipient, .IdSms = myDatiPresiDallArr.IdSms, .DataInvio = myDatiPresiDallArr.DataInvio})
         Next
@@ -234,21 +234,21 @@ Partial Public Class VisuaDelayedSms
                             If myDatiPresiDallArr.recipient = "" Then
                                 myDatiPresiDallArr.recipient = "Non Valido"
                             End If
-                            Dim aString() As Byte = Nothing
+                            Dim utf8_byte() As Byte = Nothing
                             Dim aByte As Byte
 
-                            ReDim aString(myDatiPresiDallArr.SmsText.Length - 1)
+                            ReDim utf8_byte(myDatiPresiDallArr.SmsText.Length - 1)
                             For j As Integer = 0 To myDatiPresiDallArr.SmsText.Length - 1
                                 ' A character above 255 means the text is already decoded: it is shown as it is.
-                                If AscW(myDatiPresiDallArr.SmsText(j)) > 255 Then aString = System.Text.Encoding.UTF8.GetBytes(myDatiPresiDallArr.SmsText) : Exit For
+                                If AscW(myDatiPresiDallArr.SmsText(j)) > 255 Then utf8_byte = System.Text.Encoding.UTF8.GetBytes(myDatiPresiDallArr.SmsText) : Exit For
                                 aByte = Convert.ToInt32(myDatiPresiDallArr.SmsText(j))
 
-                                aString(j) = aByte
+                                utf8_byte(j) = aByte
                             Next
 
                             Dim myStringa As String
 
-                            myStringa = System.Text.Encoding.UTF8.GetString(aString)
+                            myStringa = System.Text.Encoding.UTF8.GetString(utf8_byte)
                             myVisuaDati.Add(New DatiTabellaSms() With {.SenderId = myDatiPresiDallArr.SenderId, .SmsText = myStringa, .recipient = myDatiPresiDallArr.recipient, .IdSms = myDatiPresiDallArr.IdSms, .DataInvio = myDatiPresiDallArr.DataInvio})
                         Next
 

@@ -32,16 +32,16 @@ Public Class VisuaSmsBloccati
             If DatiSmsBlockedTemp.Address = "" Then
                 DatiSmsBlockedTemp.Address = "Non Valido"
             End If
-            Dim c As Byte
-            Dim capo() As Byte = Nothing
-            ReDim capo(DatiSmsBlockedTemp.TextSms.Length - 1)
+            Dim abyte As Byte
+            Dim utf8_byte() As Byte = Nothing
+            ReDim utf8_byte(DatiSmsBlockedTemp.TextSms.Length - 1)
             For i As Integer = 0 To (DatiSmsBlockedTemp.TextSms.Length - 1)
                 ' A character above 255 means the text is already decoded: it is shown as it is.
-                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then capo = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
-                c = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
-                capo(i) = c
+                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
+                abyte = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
+                utf8_byte(i) = abyte
             Next
-            Dim Messaggio As String = Encoding.UTF8.GetString(capo)
+            Dim Messaggio As String = Encoding.UTF8.GetString(utf8_byte)
 
             myVisuaDati.Add(New DatiTabellaDiInvio With {.IdSms = DatiSmsBlockedTemp.IdSms, .TextSms = Messaggio, .Address = DatiSmsBlockedTemp.Address, .TentativiDiInvio = DatiSmsBlockedTemp.TentativiDiInvio, .TipoDiErrore = DatiSmsBlockedTemp.TipoDiErrore})
 
@@ -190,16 +190,16 @@ Public Class VisuaSmsBloccati
                             If DatiSmsBlockedTemp.Address = "" Then
                                 DatiSmsBlockedTemp.Address = "Non Valido"
                             End If
-                            Dim c As Byte
-                            Dim capo() As Byte = Nothing
-                            ReDim capo(DatiSmsBlockedTemp.TextSms.Length - 1)
+                            Dim abyte As Byte
+                            Dim utf8_byte() As Byte = Nothing
+                            ReDim utf8_byte(DatiSmsBlockedTemp.TextSms.Length - 1)
                             For i As Integer = 0 To (DatiSmsBlockedTemp.TextSms.Length - 1)
                                 ' A character above 255 means the text is already decoded: it is shown as it is.
-                                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then capo = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
-                                c = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
-                                capo(i) = c
+                                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
+                                abyte = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
+                                utf8_byte(i) = abyte
                             Next
-                            Dim Messaggio As String = Encoding.UTF8.GetString(capo)
+                            Dim Messaggio As String = Encoding.UTF8.GetString(utf8_byte)
 
                             myVisuaDati.Add(New DatiTabellaDiInvio With {.IdSms = DatiSmsBlockedTemp.IdSms, .TextSms = Messaggio, .Address = DatiSmsBlockedTemp.Address, .TentativiDiInvio = DatiSmsBlockedTemp.TentativiDiInvio, .TipoDiErrore = DatiSmsBlockedTemp.TipoDiErrore})
 
@@ -452,16 +452,16 @@ Public Class VisuaSmsBloccati
                             If DatiSmsBlockedTemp.Address = "" Then
                                 DatiSmsBlockedTemp.Address = "Non Valido"
                             End If
-                            Dim c As Byte
-                            Dim capo() As Byte = Nothing
-                            ReDim capo(DatiSmsBlockedTemp.TextSms.Length - 1)
+                            Dim abyte As Byte
+                            Dim utf8_byte() As Byte = Nothing
+                            ReDim utf8_byte(DatiSmsBlockedTemp.TextSms.Length - 1)
                             For i As Integer = 0 To (DatiSmsBlockedTemp.TextSms.Length - 1)
                                 ' A character above 255 means the text is already decoded: it is shown as it is.
-                                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then capo = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
-                                c = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
-                                capo(i) = c
+                                If AscW(DatiSmsBlockedTemp.TextSms.Chars(i)) > 255 Then utf8_byte = Encoding.UTF8.GetBytes(DatiSmsBlockedTemp.TextSms) : Exit For
+                                abyte = Convert.ToInt32(DatiSmsBlockedTemp.TextSms.Chars(i))
+                                utf8_byte(i) = abyte
                             Next
-                            Dim Messaggio As String = Encoding.UTF8.GetString(capo)
+                            Dim Messaggio As String = Encoding.UTF8.GetString(utf8_byte)
 
                             myVisuaDati.Add(New DatiTabellaDiInvio With {.IdSms = DatiSmsBlockedTemp.IdSms, .TextSms = Messaggio, .Address = DatiSmsBlockedTemp.Address, .TentativiDiInvio = DatiSmsBlockedTemp.TentativiDiInvio, .TipoDiErrore = DatiSmsBlockedTemp.TipoDiErrore})
 

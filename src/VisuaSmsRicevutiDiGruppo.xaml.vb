@@ -78,11 +78,11 @@ Public Class VisuaSmsRicevutiDiGruppo
         End Try
         If (arrDatiIncomingSmsScelti.Count = 0) Then
             Try
-                Dim W422 As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Non ci sono sms da mostrare"
-                W422.Owner = Me
-                W422.ShowDialog()
-                If W422.DialogResult = True Then
+                FinestraMessaggio1Riga.Owner = Me
+                FinestraMessaggio1Riga.ShowDialog()
+                If FinestraMessaggio1Riga.DialogResult = True Then
                     Me.DialogResult = True
                 Else
                     Me.DialogResult = True
@@ -138,9 +138,9 @@ Public Class VisuaSmsRicevutiDiGruppo
         Dim arrDati() As String = Split(result, Costanti.Separatore1)
         If (arrDati.Length < 2) Then
             Try
-                Dim w421 As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Server Connection Error"
-                w421.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
 
             Catch ex As Exception
                 Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)
@@ -168,7 +168,7 @@ Public Class VisuaSmsRicevutiDiGruppo
 
             Try
                 If (arrDatiIncomingSms.Count = 0) Then
-                    Dim w420 As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 End If
 
             Catch ex As Exception
@@ -177,9 +177,9 @@ Public Class VisuaSmsRicevutiDiGruppo
         Else
             'Write to server Error
             Try
-                Dim w420 As New Msg1opzioni1Riga
+                Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                 My.Settings.Messaggio1Riga = "Write error to server"
-                w420.ShowDialog()
+                FinestraMessaggio1Riga.ShowDialog()
 
             Catch ex As Exception
                 Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)
@@ -221,10 +221,10 @@ Public Class VisuaSmsRicevutiDiGruppo
 
     Private Sub MyMsMsg1opzioni1Riga(ByVal messaggio As String)
         My.Settings.Messaggio1Riga = messaggio
-        Dim W1 As New Msg1opzioni1Riga
-        W1.Owner = Me
+        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
+        FinestraMessaggio1Riga.Owner = Me
         Try
-            W1.ShowDialog()
+            FinestraMessaggio1Riga.ShowDialog()
         Catch ex As Exception
             Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)
         End Try
@@ -241,10 +241,10 @@ Public Class VisuaSmsRicevutiDiGruppo
             Exit Sub
         End If
 
-        Dim w4 As New Msg2opzioni1Riga
+        Dim Msg2 As New Msg2opzioni1Riga
         My.Settings.Messaggio1Riga = "Confermi cancellazione degli sms?"
-        w4.ShowDialog()
-        If w4.DialogResult <> True Then
+        Msg2.ShowDialog()
+        If Msg2.DialogResult <> True Then
             Exit Sub
         End If
         For i = 0 To ListView1.SelectedItems.Count - 1
@@ -254,9 +254,9 @@ Public Class VisuaSmsRicevutiDiGruppo
         Next
         cancellaSmsBackground.RunWorkerAsync()
         Try
-            Dim w422 As New MsgDiAttesa
-            w422.myMessage = "Cancellazione in corso ...."
-            w422.ShowDialog()
+            Dim WinMsgDiAttesa As New MsgDiAttesa
+            WinMsgDiAttesa.myMessage = "Cancellazione in corso ...."
+            WinMsgDiAttesa.ShowDialog()
         Catch ex As Exception
             EventClass.ChiudiWinDiAttesa()
             Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)
@@ -308,9 +308,9 @@ Public Class VisuaSmsRicevutiDiGruppo
             If (arrDati.Length < 2) Then
                 Try
                     EventClass.ChiudiWinDiAttesa()
-                    Dim w421 As New Msg1opzioni1Riga
+                    Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                     My.Settings.Messaggio1Riga = "Server Connection Error"
-                    w421.ShowDialog()
+                    FinestraMessaggio1Riga.ShowDialog()
 
                 Catch ex As Exception
                     Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)
@@ -376,9 +376,9 @@ Public Class VisuaSmsRicevutiDiGruppo
                 Else
                     Try
                         EventClass.ChiudiWinDiAttesa()
-                        Dim w421 As New Msg1opzioni1Riga
+                        Dim FinestraMessaggio1Riga As New Msg1opzioni1Riga
                         My.Settings.Messaggio1Riga = "Write Error to Server"
-                        w421.ShowDialog()
+                        FinestraMessaggio1Riga.ShowDialog()
 
                     Catch ex As Exception
                         Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)

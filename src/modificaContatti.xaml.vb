@@ -64,12 +64,12 @@ Partial Public Class modificaContatti
         'cancello il contatto nella mia variabile globale datirubrica
         For a = 0 To Costanti.datiRubrica.Count - 1
             If Costanti.datiRubrica.Item(a).NomeGruppo.ToLower = NomeGruppoDiLavoro.ToLower Then
-                Dim DatidellUnicoContattodelGruppo As DatiGruppi = Costanti.datiRubrica.Item(a)
+                Dim DatiUnicoGruppo As DatiGruppi = Costanti.datiRubrica.Item(a)
 
-                For index = 0 To DatidellUnicoContattodelGruppo.ElencoContatti.Count - 1
-                    If DatidellUnicoContattodelGruppo.ElencoContatti.Item(index).PhoneNumber = CellulareDaCancellare Then
+                For index = 0 To DatiUnicoGruppo.ElencoContatti.Count - 1
+                    If DatiUnicoGruppo.ElencoContatti.Item(index).PhoneNumber = CellulareDaCancellare Then
                         ' lo trovato, lo elimino
-                        DatidellUnicoContattodelGruppo.ElencoContatti.RemoveAt(index)
+                        DatiUnicoGruppo.ElencoContatti.RemoveAt(index)
                         Exit For
                     End If
                 Next
@@ -137,13 +137,13 @@ Partial Public Class modificaContatti
         'modifico il contatto nella mia variabile globale datirubrica
         For a = 0 To Costanti.datiRubrica.Count - 1
             If Costanti.datiRubrica.Item(a).NomeGruppo.ToLower = NomeGruppoDiLavoro.ToLower Then
-                Dim DatidellUnicoContattodelGruppo As DatiGruppi = Costanti.datiRubrica.Item(a)
+                Dim DatiUnicoGruppo As DatiGruppi = Costanti.datiRubrica.Item(a)
 
-                For index = 0 To DatidellUnicoContattodelGruppo.ElencoContatti.Count - 1
-                    If DatidellUnicoContattodelGruppo.ElencoContatti.Item(index).PhoneNumber = PhoneNumber_Vecchio Then
+                For index = 0 To DatiUnicoGruppo.ElencoContatti.Count - 1
+                    If DatiUnicoGruppo.ElencoContatti.Item(index).PhoneNumber = PhoneNumber_Vecchio Then
                         ' lo trovato, lo sostituisco
-                        DatidellUnicoContattodelGruppo.ElencoContatti.Item(index).PhoneNumber = PhoneNumber_Nuovo
-                        DatidellUnicoContattodelGruppo.ElencoContatti.Item(index).Nominativo = Nominativo_Nuovo
+                        DatiUnicoGruppo.ElencoContatti.Item(index).PhoneNumber = PhoneNumber_Nuovo
+                        DatiUnicoGruppo.ElencoContatti.Item(index).Nominativo = Nominativo_Nuovo
                         Exit For
                     End If
                 Next
@@ -181,19 +181,19 @@ Partial Public Class modificaContatti
         ' ciclo sull'elenco contatti del Gruppo e elimino gli eventuali doppioni
         For index = 0 To ElencoContattiDiGruppo.Count - 1
             Dim phoneNumberDaControllare As String = ElencoContattiDiGruppo(index).PhoneNumber
-            Dim aggiungi As Boolean = False
+            Dim ceDoppio As Boolean = False
             For j = index + 1 To ElencoContattiDiGruppo.Count - 1
                 Dim phoneNumberDaApprovare As String = ElencoContattiDiGruppo(j).PhoneNumber
 
                 If phoneNumberDaControllare = phoneNumberDaApprovare Then
                     'è un doppione
-                    aggiungi = True
+                    ceDoppio = True
                     Exit For
                 End If
             Next
 
-            ' se aggiungi = False allora aggiungo il contatto all'elenco
-            If aggiungi = False Then
+            ' se ceDoppio = False allora aggiungo il contatto all'elenco
+            If ceDoppio = False Then
                 ElencoContattiSenzaDoppioni.Add(ElencoContattiDiGruppo(index))
             End If
 
