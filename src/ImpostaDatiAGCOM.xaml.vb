@@ -267,19 +267,19 @@ Partial Public Class ImpostaDatiAGCOM
         ' this version even if a later check stops the save.
         TextBoxElencoAlias.Text = ElencoAliasCorretto
 
-        Dim MyDenominazione As String = ""        '  #PaginaAziendale
-        Dim MyIndirizzo As String = ""   '         #PaginaAziendale
-        Dim MyCAP As String = ""           '       #PaginaAziendale
-        Dim MyCitta As String = ""       '         #PaginaAziendale
-        Dim MyProvincia As String = ""         '     #PaginaAziendale
-        Dim MyNazione As String = ""           '    #PaginaAziendale
-        Dim MyPartitaIVA As String = ""   '#StringBox: Codice=TEXT1          #PaginaAziendale
-        Dim MyCodiceFiscale As String = ""  ' '#StringBox: Codice=TEXT2     #PaginaAziendale
-        Dim MyTelefono As String = ""       '     #PaginaAziendale
-        Dim MyCellulare As String = ""        '    #PaginaAziendale
-        Dim MyEmail As String = ""         '      #PaginaAziendale
-        Dim MyEmailPEC As String = ""   '                      #PaginaAziendale
-        Dim MySitoWeb As String = ""    '           #PaginaAziendale
+        Dim MyDenominazione As String = ""
+        Dim MyIndirizzo As String = ""
+        Dim MyCAP As String = ""
+        Dim MyCitta As String = ""
+        Dim MyProvincia As String = ""
+        Dim MyNazione As String = ""
+        Dim MyPartitaIVA As String = ""
+        Dim MyCodiceFiscale As String = ""
+        Dim MyTelefono As String = ""
+        Dim MyCellulare As String = ""
+        Dim MyEmail As String = ""
+        Dim MyEmailPEC As String = ""
+        Dim MySitoWeb As String = ""
 
 
         'Denominazione

@@ -57,9 +57,6 @@ Public Class ImpostaMittenteSms
             ' reaching the caller.
             Dim Form As New ImpostaDatiAGCOM
             Form.ShowDialog()
-            If Not Form.DialogResult Then
-
-            End If
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground)
         End Try
@@ -91,9 +88,6 @@ Public Class ImpostaMittenteSms
             MsgBox(ex.Message, MsgBoxStyle.SystemModal + MsgBoxStyle.MsgBoxSetForeground)
             Return
         End Try
-        If Form1.DialogResult Then
-
-        End If
 
     End Sub
 

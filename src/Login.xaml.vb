@@ -168,7 +168,6 @@ Public Class Login
         End Try
         If FinestraModificaPassword.DialogResult Then
             TextBoxPassword.Password = My.Settings.Password
-        Else
         End If
     End Sub
 
@@ -204,9 +203,6 @@ Public Class Login
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.MsgBoxSetForeground + MsgBoxStyle.SystemModal)
         End Try
-        If FinestraRecuperaPassword.DialogResult Then
-        Else
-        End If
     End Sub
 
 

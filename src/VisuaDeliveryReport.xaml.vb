@@ -70,23 +70,6 @@ Public Class VisuaDeliveryReport ' NO debe ereditare da Window, lo prende dallo 
          End If
       End If
 
-      If campo = "TestoSms" Then
-         If proprieta = "TestoSms" Then
-            ' bisogna invertire l'ordinamento.
-            If ordineApplicato = ListSortDirection.Ascending Then
-               ListView1.Items.SortDescriptions.Clear()
-               ListView1.Items.SortDescriptions.Add(New ComponentModel.SortDescription(proprieta, ComponentModel.ListSortDirection.Descending))
-            Else
-               ListView1.Items.SortDescriptions.Clear()
-               ListView1.Items.SortDescriptions.Add(New ComponentModel.SortDescription(proprieta, ComponentModel.ListSortDirection.Ascending))
-            End If
-         Else
-            ' di norma si ordina in ordine Decrescente
-            ListView1.Items.SortDescriptions.Clear()
-            ListView1.Items.SortDescriptions.Add(New ComponentModel.SortDescription("TestoSms", ComponentModel.ListSortDirection.Descending))
-         End If
-      End If
-
       If campo = "RisultatoInvio" Then
          If proprieta = "RisultatoInvio" Then
             ' bisogna invertire l'ordinamento.

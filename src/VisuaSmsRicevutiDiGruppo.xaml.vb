@@ -82,11 +82,7 @@ Public Class VisuaSmsRicevutiDiGruppo
                 My.Settings.Messaggio1Riga = "Non ci sono sms da mostrare"
                 FinestraMessaggio1Riga.Owner = Me
                 FinestraMessaggio1Riga.ShowDialog()
-                If FinestraMessaggio1Riga.DialogResult = True Then
-                    Me.DialogResult = True
-                Else
-                    Me.DialogResult = True
-                End If
+                Me.DialogResult = True
                 Me.Close()
             Catch ex As Exception
                 Call MsgBox(ex.Message, vbSystemModal + MsgBoxStyle.MsgBoxSetForeground)
