@@ -171,14 +171,14 @@ Public Class RecuperoPinRegistrazione
         For i As Integer = 0 To (Me.TextBoxNumCell.Text.Length - 1)
             currentCharacter = Me.TextBoxNumCell.Text.Substring(i, 1)
             If Not IsNumeric(currentCharacter) Then
-                inputText = (inputText.Replace(currentCharacter, String.Empty))
+                inputText = inputText.Replace(currentCharacter, String.Empty)
                 toRemove = 1
             End If
         Next
         Me.TextBoxNumCell.Text = inputText
         ' The caret moves back one place whenever anything was removed, which matches a single
         ' typed character.
-        Me.TextBoxNumCell.[Select]((startPosition - toRemove), 0)
+        Me.TextBoxNumCell.Select(startPosition - toRemove, 0)
     End Sub
 
 End Class
